@@ -1,6 +1,6 @@
 Imports Microsoft.Win32, System.ComponentModel
 
-Module MA
+Public Module MA
     ''' <summary>
     ''' Gray is 128,128,128, so this gives 118,118,118.
     ''' </summary>

@@ -126,6 +126,128 @@ Partial Public Class MilestoneArchiver
 
 #End Region
 #Region "Stage1_Panel"
+    ''' <summary>
+    ''' Builds the Stage I controls on the first call only. It then brings up the current slot,
+    ''' which Slot_Navigation summarises, and focuses the slot selector.
+    ''' </summary>
+    Protected Friend Sub Load_StageI()
+        If Stage1_Panel.Controls.Count < 7 Then
+            With Select_Slot
+                .BackColor = Color.White
+                .Cursor = Cursors.Arrow
+                For i As Integer = 1 To 15
+                    .Items.Add("Slot : " & Format(i, "00"))
+                Next
+                .Location = New Point(6, 6)
+                .Name = "Select_Slot"
+                .ReadOnly = True
+                .Size = New Size(74, 19)
+                .TabStop = False
+                .Tag = "Stage I"
+                AddHandler .SelectedItemChanged, AddressOf Slot_Navigation
+                AddHandler .Enter, AddressOf Validate_Stage
+                AddHandler .Enter, AddressOf Slot_Select_Change
+                AddHandler .Leave, AddressOf Validate_Leave
+                AddHandler .GotFocus, AddressOf Hide_Caret
+            End With
 
+            With Select_SlotLB
+                .AutoSize = False
+                .BackColor = Color.Transparent
+                .ForeColor = Color.Goldenrod
+                .Location = New Point(92, 6)
+                .Name = "Select_SlotLB"
+                .Size = New Size(221, 225)
+                .Tag = "Stage I"
+            End With
+
+            With ExtractItems
+                .BackColor = Color.White
+                .Cursor = Cursors.Arrow
+                .Enabled = False
+                .Location = New Point(92, 210)
+                .Name = "ExtractItems"
+                .ReadOnly = True
+                .Size = New Size(221, 19)
+                .TabStop = False
+                .Tag = "Stage I"
+                .Visible = False
+                AddHandler .SelectedItemChanged, AddressOf Archive_Navigation
+                AddHandler .KeyUp, AddressOf Control_KeyUp
+                AddHandler .Enter, AddressOf Slot_Select_Change
+                AddHandler .Leave, AddressOf Validate_Leave
+            End With
+
+            With Stage1_EPassword
+                .Enabled = False
+                .Location = New Point(92, 235)
+                .Name = "Stage1_EPassword"
+                .PasswordChar = "x"c
+                .Size = New Size(195, 19)
+                .TabStop = False
+                .Tag = "Stage I"
+                .Visible = False
+                AddHandler .KeyDown, AddressOf Control_KeyDown
+                AddHandler .KeyUp, AddressOf Control_KeyUp
+            End With
+
+            With Stage1_EPasswordLB
+                .BackColor = Color.Transparent
+                .BackgroundImage = My.Resources.Password_Normal
+                .Enabled = False
+                .Location = New Point(293, 235)
+                .Name = "Stage1_EPasswordLB"
+                .Size = New Size(20, 19)
+                .Tag = "Stage I"
+                .Visible = False
+                AddHandler .MouseClick, AddressOf Control_MouseClick
+                AddHandler .MouseDown, AddressOf Control_MouseDown
+                AddHandler .MouseHover, AddressOf Control_MouseHover
+                AddHandler .MouseLeave, AddressOf Control_MouseLeave
+            End With
+
+            ' The extract and delete buttons come from Cypher.dll, as the navigation arrows do.
+            Dim BTNType As Type = Reflection.Assembly.LoadFrom(CoreSTR & "\Cypher.dll").GetType("Cypher.Pelronor.Controls.TriggerBTN")
+            ExtractBTN = BTNType.InvokeMember("New()", Reflection.BindingFlags.CreateInstance, Type.DefaultBinder, "", New Object() {})
+            DeleteBTN = BTNType.InvokeMember("New()", Reflection.BindingFlags.CreateInstance, Type.DefaultBinder, "", New Object() {})
+            With ExtractBTN
+                .Enabled = False
+                .Location = New Point(6, 40)
+                .Size = New Size(74, 20)
+                .Text = "Extract"
+                AddHandler TryCast(ExtractBTN, Control).MouseClick, AddressOf Extract
+            End With
+            With DeleteBTN
+                .Enabled = False
+                .Location = New Point(6, 66)
+                .Size = New Size(74, 20)
+                .Text = "Delete"
+                AddHandler TryCast(DeleteBTN, Control).MouseClick, AddressOf Delete_Slot
+            End With
+
+            With Stage1_Panel
+                .BackColor = Color.Transparent
+                .Controls.AddRange(New Control() {Select_Slot, Select_SlotLB, ExtractItems, Stage1_EPassword, _
+                                    Stage1_EPasswordLB, CType(ExtractBTN, Control), CType(DeleteBTN, Control)})
+                .Name = "Stage1_Panel"
+                .Location = New Point(0, 36)
+                .Size = New Size(ClientSize.Width, 264)
+                Me.Controls.Add(Stage1_Panel)
+            End With
+        Else
+            Stage1_Panel.Enabled = True
+            Stage1_Panel.Visible = True
+        End If
+
+        ' A slot changed by the selector is summarised by its SelectedItemChanged handler;
+        ' otherwise the summary is brought up here.
+        Dim SlotIndex As Integer = Math.Max(Select_Slot.Items.IndexOf(CurrentSlot), 0)
+        If Select_Slot.SelectedIndex = SlotIndex Then
+            Slot_Navigation(Select_Slot, New System.EventArgs)
+        Else
+            Select_Slot.SelectedIndex = SlotIndex
+        End If
+        Select_Slot.Focus()
+    End Sub
 #End Region
 End Class

@@ -3,16 +3,6 @@ Imports System.Reflection
 Partial Public Class MilestoneArchiver
     Inherits System.Windows.Forms.Form
 
-    Private Stage1_LB, Stage2_LB,
-            Stage3_LB, Stage4_LB As MA.WebLabel
-    Private ProNameTXT,
-            OrigDirTXT,
-            ArchDirTXT,
-            SecDirTXT As TextBox
-    Private ProtypeDUD,
-            ComSele,
-            ComSett As DomainUpDown
-
     ''' <summary>
     ''' Runs leave-validation on every control in the named panel except the sender. A missing panel
     ''' or any failure is ignored and ends the loop.

@@ -10,7 +10,7 @@ Partial Public Class MilestoneArchiver
     Inherits System.Windows.Forms.Form
 
 #Region "Functions - Auto-Archive Procedures"
-    Private Sub Suspend_AutoArchive()
+    Private Sub AASuspend_MA()
         If MA_ContextMenu.MenuItems.ContainsKey("Item_SusArchive") = True Then
             ' A checked item means auto-archive is suspended, so clicking it resumes the timer and
             ' stores 0. Otherwise it stops the timer and stores 1.
@@ -465,6 +465,71 @@ All_Thread_Aborted:
             IND_Thread.Start(Slot)
         Catch ex As Exception
         End Try
+    End Sub
+    ''' <summary>
+    ''' The Archive submenu items keep their slot key in Tag.
+    ''' </summary>
+    Private Sub Individual_Archive(ByVal sender As Object, ByVal e As EventArgs)
+        IND_ArchiveMI(sender.Tag)
+    End Sub
+    ''' <summary>
+    ''' Asks which saved projects to archive, remembers the choice for /indc_slc and archives them.
+    ''' </summary>
+    Private Sub Load_Archive_File(ByVal sender As Object, ByVal e As EventArgs)
+        ArchRemember_STR = Registry.GetValue(ConfigSTR, "ArchRemember", "")
+        Dim Selector As New Form With {.Text = "Selective Archive", .ClientSize = New Size(220, 250), .FormBorderStyle = FormBorderStyle.FixedDialog, .MaximizeBox = False, .MinimizeBox = False, .StartPosition = FormStartPosition.CenterScreen}
+        Dim Projects As New CheckedListBox With {.CheckOnClick = True, .Location = New Point(6, 6), .Size = New Size(208, 206)}
+        Dim Archive_BTN As New Button With {.DialogResult = DialogResult.OK, .Location = New Point(73, 218), .Text = "Archive"}
+        For i As Integer = 1 To 15
+            ' Items read "Slot : 01 - Name"; the first nine characters are the slot key.
+            ProjectSelector_STR = "Slot : " & Format(i, "00")
+            If Registry.GetValue(RegSTR & ProjectSelector_STR, "", Nothing) = "[Occupied]" Then
+                Projects.Items.Add(ProjectSelector_STR & " - " & Registry.GetValue(RegSTR & ProjectSelector_STR, 1, Nothing), ArchRemember_STR.Contains(ProjectSelector_STR))
+            End If
+        Next
+        Selector.Controls.AddRange(New Control() {Projects, Archive_BTN})
+        Selector.AcceptButton = Archive_BTN
+        If Selector.ShowDialog() = DialogResult.OK Then
+            ArchRemember_STR = String.Join(ChrCon, Projects.CheckedItems.Cast(Of String).Select(Function(Item) Item.Substring(0, 9)))
+            Registry.SetValue(ConfigSTR, "ArchRemember", ArchRemember_STR)
+            SLC_ArchiveMI()
+        End If
+        Selector.Dispose()
+    End Sub
+    ''' <summary>
+    ''' Archives one slot on a thread named for the caller, then suspends the caller until
+    ''' Create_Archive resumes it.
+    ''' </summary>
+    Private Sub Archive_Slot(ByVal Slot As String, ByVal Caller As String)
+        Control.CheckForIllegalCrossThreadCalls = False
+        Dim Archival_Thread As New Thread(AddressOf Create_Archive) With {.Name = Caller}
+        Archival_Thread.Start(Slot)
+        Thread.CurrentThread.Suspend()
+    End Sub
+    Private Sub IND_Arch(ByVal Slot As Object)
+        MA_NotificationIcon.Icon = My.Resources.busyIco
+        Archive_Slot(Slot, "_--")
+        MA_NotificationIcon.Icon = My.Resources.Ebony_Ivory
+    End Sub
+    Private Sub ALL_Arch()
+        MA_NotificationIcon.Icon = My.Resources.busyIco
+        For i As Integer = 1 To 15
+            If Registry.GetValue(RegSTR & "Slot : " & Format(i, "00"), "", Nothing) = "[Occupied]" Then Archive_Slot("Slot : " & Format(i, "00"), "_+")
+        Next
+        MA_NotificationIcon.Icon = My.Resources.Ebony_Ivory
+    End Sub
+    ''' <summary>
+    ''' Archives the remembered selection, then shuts the computer down when SLC_Shutdown is set.
+    ''' </summary>
+    Private Sub SLC_Arch()
+        ArchRemember_STR = Registry.GetValue(ConfigSTR, "ArchRemember", "")
+        SLC = ArchRemember_STR.Split(New String() {ChrCon}, StringSplitOptions.RemoveEmptyEntries)
+        MA_NotificationIcon.Icon = My.Resources.busyIco
+        For Each Slot As String In SLC
+            Archive_Slot(Slot, "_happy")
+        Next
+        MA_NotificationIcon.Icon = My.Resources.Ebony_Ivory
+        If CBool(Registry.GetValue(ConfigSTR, "SLC_Shutdown", 0)) Then Process.Start("shutdown.exe", "-s -t 00")
     End Sub
 #End Region
 

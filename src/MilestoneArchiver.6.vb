@@ -246,9 +246,9 @@ ResetExtractPanel:
         Try
             ' Errors reading the archive, such as a missing or corrupt file, are swallowed and
             ' nothing is shown.
-            Using zip As Zip.ZipFile = Zip.ZipFile.Read(File_Location)
+            Using Archive As Zip.ZipFile = Zip.ZipFile.Read(File_Location)
                 Dim e As Zip.ZipEntry
-                For Each e In zip
+                For Each e In Archive
                     If e.UsesEncryption Then
                         Try
                             ' A non-empty password typed in the shown box overrides the stored

@@ -5,8 +5,9 @@ Imports System.Reflection
 Partial Public Class MilestoneArchiver
     Inherits Form
 
-    Protected Friend Sub AutoArch()
+    Protected Friend Sub AutoArch(Optional ByVal sender As Object = Nothing, Optional ByVal e As EventArgs = Nothing)
         On Error Resume Next
+        Stage4_AutoArch_Timer.Start()
         ' 108 is the Stage 4 height with no schedule and 144 the height with one. Any other height
         ' leaves the controls untouched.
         If Me.ClientSize.Height = 108 Then
@@ -92,7 +93,7 @@ Partial Public Class MilestoneArchiver
 #End Region
 
 #Region "Background Operation"
-    Protected Friend MA_ContextMenu As New ContextMenu
+    Protected Friend WithEvents MA_ContextMenu As New ContextMenu
     Protected Friend WithEvents MA_NotificationIcon As New NotifyIcon
     Protected Friend WithEvents MA_ToolTip As New ToolTip
     Protected Friend DefClose As Boolean = False, ShowUS As Boolean = False
@@ -101,7 +102,7 @@ Partial Public Class MilestoneArchiver
 #Region "Graphic Illustration"
     Protected Friend CollapseBoo As Boolean = False
     Protected Friend FadeControls As Integer = 0, FadeType As Integer = 0
-    Protected Friend LoadAssembly As [Assembly] = Nothing, TypesInAssembly As Type() = Nothing
+    Protected Friend LoadAssembly As [Assembly] = Nothing
     ''' <summary>
     ''' ZipExt has four slots, 0 to 3, filled in New in the D_CM order: BZip, Zip, GZip, 7Zip.
     ''' </summary>
@@ -120,7 +121,7 @@ Partial Public Class MilestoneArchiver
     ''' <summary>
     ''' The thread is created here but not started.
     ''' </summary>
-    Protected Friend Archive_Thread As New Thread(AddressOf Me.Archive_ThreadStart)
+    Protected Friend Archive_Thread As New Thread(AddressOf Me.Create_Archive)
     ''' <summary>
     ''' A Windows Forms timer cannot tick faster than the system timer resolution, so 1 ms means as
     ''' fast as the message loop allows.
@@ -138,7 +139,7 @@ Partial Public Class MilestoneArchiver
 
 #Region "Declarations"
     Protected Friend Global_Panel As New Panel With {.Tag = "Global"}
-    Protected Friend Stage1_LB, Stage2_LB, Stage3_LB, Stage4_LB As New Global.MA.WebLabel
+    Protected Friend Stage1_LB, Stage2_LB, Stage3_LB, Stage4_LB As New MA.WebLabel
     Protected Friend Stage1_Validity(1) As Boolean
     Protected Friend Stage1_Panel As New Panel
     Protected Friend Select_Slot, ExtractItems As New DomainUpDown
@@ -150,7 +151,7 @@ Partial Public Class MilestoneArchiver
     Protected Friend Stage2_Panel As New Panel
     Protected PrSetLB As New Label
     Protected ProNameTXT, OrigDirTXT, ArchDirTXT, SecDirTXT As New TextBox
-    Protected FTPSetLB As New Global.MA.WebLabel
+    Protected FTPSetLB As New MA.WebLabel
     Protected ProtypeDUD As New DomainUpDown
     Protected Stage3_Validity(2) As Boolean
     Protected Stage3_Panel As New Panel
@@ -192,6 +193,7 @@ Partial Public Class MilestoneArchiver
         If ShowUS Then Call Visibility()
 
         ZipExt(0) = ".bz2" : ZipExt(1) = ".zip" : ZipExt(2) = ".gz" : ZipExt(3) = ".7z"
+        ChrCon = ";"
     End Sub
 
     Protected Friend Sub MA_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing

@@ -169,11 +169,8 @@ Partial Public Class MilestoneArchiver
     Friend WithEvents Panel1 As System.Windows.Forms.Panel
     Friend WithEvents Panel2 As System.Windows.Forms.Panel
     Protected Friend CurrentSlot As String
-    Protected Friend WithEvents MA_ContextMenu As System.Windows.Forms.ContextMenu
     Protected Friend ProName, ProType, OrigDir, ArchDir, SecArchDir, ComType, ComLevel, ComEncrypt, ComPassword, AutArch, AutArchInt As String
     Public tProName, tProType, tOrigDir, tArchDir, tSecArchDir, tComType, tComLevel, tComEncrypt, tComPassword, tAutArch, tAutArchInt As String
-    Protected Friend ShowUS As Boolean
-    Dim FadeType As Integer
     Protected Friend TypesInAssembly As Type
     Dim ALL_Thread As Thread
     Dim SLC_Thread As Thread
