@@ -26,7 +26,7 @@ Public Module MA
         On Error Resume Next
         Dim Hkey As String() = Registry.CurrentUser.OpenSubKey(Loc).GetSubKeyNames()
         For Each value In Hkey
-            If value = SubKeyName Then RegKeyExists = True
+            If String.Equals(value, SubKeyName, StringComparison.OrdinalIgnoreCase) Then RegKeyExists = True
         Next
         Return RegKeyExists
     End Function

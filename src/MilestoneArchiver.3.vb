@@ -153,7 +153,7 @@ Partial Public Class MilestoneArchiver
                                 SetValue(RegKeyTmp, 9, "AES 256-bit", RegistryValueKind.String)
                                 ' Value 10 holds the AESEncrypt output of the text, never the text
                                 ' itself.
-                                SetValue(RegKeyTmp, 10, AESEncrypt(.Text, "ENCRYPTION_PASSWORD", "ENCRYPTION_SALT"))
+                                SetValue(RegKeyTmp, 10, AESEncrypt(.Text, "<AES-KEY>", "<AES-SALT>"))
                             End If
                         End If
                     End With

@@ -243,7 +243,7 @@ ZipArchive:
                                 Case "folder"
                                     ' The entry root keeps the source folder's own name, from its
                                     ' last backslash onward.
-                                    .AddDirectory(tempLoadArray(2), tempLoadArray(2).Substring(tempLoadArray(2).LastIndexOf("\")))
+                                    .AddDirectory(tempLoadArray(2), tempLoadArray(2).Substring(tempLoadArray(2).LastIndexOfAny({"\"c, "/"c})))
                             End Select
                             For arcInt = 0 To .Count - 1
                                 ArchEntry = Archive(arcInt)

@@ -19,7 +19,7 @@ Partial Public Class MilestoneArchiver
             Else
                 ' A path not ending in a backslash keeps only its last folder, e.g. "C:\Work\Proj"
                 ' becomes "..\Proj".
-                OrigDir = ".." & OrigDir.Substring(OrigDir.LastIndexOf("\"))
+                OrigDir = ".." & OrigDir.Substring(OrigDir.LastIndexOfAny({"\"c, "/"c}))
             End If
             ' Text longer than 21 characters keeps the first 21 and gets "..." appended, giving at
             ' most 24.
@@ -28,14 +28,14 @@ Partial Public Class MilestoneArchiver
         If Not IsNothing(ArchDir) Then
             If ArchDir.EndsWith("\") Then
             Else
-                ArchDir = ".." & ArchDir.Substring(ArchDir.LastIndexOf("\"))
+                ArchDir = ".." & ArchDir.Substring(ArchDir.LastIndexOfAny({"\"c, "/"c}))
             End If
             If ArchDir.ToString.Length > 21 Then ArchDir = ArchDir.ToString.Remove(21) & "..."
         End If
         If Not IsNothing(SecArchDir) Then
             If SecArchDir.EndsWith("\") Then
             Else
-                SecArchDir = ".." & SecArchDir.Substring(SecArchDir.LastIndexOf("\"))
+                SecArchDir = ".." & SecArchDir.Substring(SecArchDir.LastIndexOfAny({"\"c, "/"c}))
             End If
             If SecArchDir.ToString.Length > 21 Then SecArchDir = SecArchDir.ToString.Remove(21) & "..."
         End If
@@ -52,7 +52,9 @@ Partial Public Class MilestoneArchiver
             .Text &= "Auto-Archive: " & AutArch & vbNewLine & vbNewLine
             .Text &= "  Auto-Archive Interval: " & AutArchInt & vbNewLine
         End With
-        If ExtractItems.Items.Count > 0 Then ExtractItems.Items.Clear()
+        ' Mono's DomainUpDown keeps a stale selection and item text after Items.Clear, so the
+        ' selection is dropped and the items removed one by one.
+        ExtractItems.SelectedIndex = -1 : Do While ExtractItems.Items.Count > 0 : ExtractItems.Items.RemoveAt(0) : Loop
         ' AndAlso keeps OpenSubKey from running when the key is missing, where it would return
         ' Nothing.
         If RegKeyExists("Software\Pelronor\Milestone Archiver", sender.Text) AndAlso Registry.CurrentUser.OpenSubKey("Software\Pelronor\Milestone Archiver\" & sender.Text).ValueCount > 0 Then
@@ -192,7 +194,7 @@ Partial Public Class MilestoneArchiver
                                 ' Example: archive "D:\Arch\p1.bz2" and chosen folder "E:\Out"
                                 ' give "\p1.bz2", then "E:\Out\p1". Only the last extension is
                                 ' removed.
-                                SaveLocation = ArchiveLocation.Substring(ArchiveLocation.LastIndexOf("\"))
+                                SaveLocation = ArchiveLocation.Substring(ArchiveLocation.LastIndexOfAny({"\"c, "/"c}))
                                 SaveLocation = .SelectedPath & (SaveLocation.Remove(SaveLocation.LastIndexOf(".")))
 
                                 ' Taken from the shown name and lowercased, e.g. "p1.tar.GZ" gives
@@ -288,7 +290,7 @@ ResetExtractPanel:
     Private Sub Update_ExtractItems(ByVal Slot As String, Optional ByVal Clear_First As Boolean = True)
         ' Any error is shown in a message box and the rest is skipped.
         On Error GoTo Skip
-        If Clear_First Then ExtractItems.Items.Clear()
+        If Clear_First Then ExtractItems.SelectedIndex = -1 : Do While ExtractItems.Items.Count > 0 : ExtractItems.Items.RemoveAt(0) : Loop
         tempExtractItems_List.Clear()
         ExtractItems_List.Clear()
 
@@ -340,8 +342,8 @@ Skip:
         Dim NFO_Size As String = NFO.Length
         ' True unless the path ends in a backslash, so "D:\Backups\Arch" shows "...\Arch" while a
         ' drive root like "D:\" stays as is.
-        If NFO_Path.LastIndexOf("\") < NFO_Path.Count - 1 Then
-            NFO_Path = "..." & NFO_Path.Substring(NFO_Path.LastIndexOf("\"))
+        If NFO_Path.LastIndexOfAny({"\"c, "/"c}) < NFO_Path.Count - 1 Then
+            NFO_Path = "..." & NFO_Path.Substring(NFO_Path.LastIndexOfAny({"\"c, "/"c}))
         End If
         Select Case NFO_Extension.ToLower
             Case ".zip"

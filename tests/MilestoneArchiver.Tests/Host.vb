@@ -1,0 +1,149 @@
+Imports System.Reflection
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Starts the form as the program does, with a registry of the test run's own (HOME is set by
+''' test.sh) and HKLM CoreSTR pointing at the stand-ins' folder.
+''' </summary>
+Module Host
+    Public ReadOnly Root As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Host).Assembly.Location), "../../../../.."))
+    Public ReadOnly Helper As String = Root & "/stubs/bin/"
+    Public ReadOnly Work As String = Path.Combine(Environment.GetEnvironmentVariable("HOME"), "work")
+    Public Const RegSTR As String = "HKEY_CURRENT_USER\Software\Pelronor\Milestone Archiver\"
+
+    ''' <summary>
+    ''' Clears the program's registry and the work folder; the test then sets what it needs.
+    ''' </summary>
+    Sub Reset()
+        Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Pelronor", "CoreSTR", Helper)
+        Registry.CurrentUser.DeleteSubKeyTree("Software\Pelronor", False)
+        If Directory.Exists(Work) Then Directory.Delete(Work, True)
+        Directory.CreateDirectory(Work)
+        For Each Log As String In {Helper & "Launcher.log", Helper & "commands.log"}
+            File.Delete(Log)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The form as MyApplication creates it, then the Startup check.
+    ''' </summary>
+    Function Open() As MilestoneArchiver.MilestoneArchiver
+        Dim Form As New MilestoneArchiver.MilestoneArchiver()
+        Form.CCS()
+        WaitFor(Function() False, 0.3)
+        Return Form
+    End Function
+
+    Function WaitFor(ByVal Condition As Func(Of Boolean), Optional ByVal Seconds As Double = 15) As Boolean
+        Dim Deadline As Date = Now.AddSeconds(Seconds)
+        Do Until Condition()
+            If Now > Deadline Then Return False
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+        Return True
+    End Function
+
+    Function Member(ByVal Target As Object, ByVal Name As String) As Object
+        Return Target.GetType().GetField(Name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(Target)
+    End Function
+
+    Function Invoke(ByVal Target As Object, ByVal Name As String, ParamArray Args() As Object) As Object
+        Return Target.GetType().GetMethod(Name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(Target, Args)
+    End Function
+
+    Function Click(Optional ByVal Button As MouseButtons = MouseButtons.Left) As MouseEventArgs
+        Return New MouseEventArgs(Button, 1, 0, 0, 0)
+    End Function
+
+    ''' <summary>
+    ''' A saved project in Slot : NN, its files in folders of its own under Work.
+    ''' </summary>
+    Sub SaveProject(ByVal Form As MilestoneArchiver.MilestoneArchiver, ByVal Number As Integer, ByVal Name As String, ByVal Type As String, ByVal Method As String, Optional ByVal Password As String = Nothing, Optional ByVal Schedule As String = "None", Optional ByVal Interval As String = "None")
+        Dim Key As String = RegSTR & "Slot : " & Format(Number, "00")
+        Dim Source As String = Path.Combine(Work, Name, "source")
+        Directory.CreateDirectory(Source)
+        If Type = "File" Then
+            Source = Path.Combine(Source, Name & ".txt")
+            File.WriteAllText(Source, "Milestone of " & Name & " " & New String("x"c, 500))
+        Else
+            File.WriteAllText(Path.Combine(Source, "notes.txt"), "Notes of " & Name)
+        End If
+        For Each Folder As String In {"archive", "backup"}
+            Directory.CreateDirectory(Path.Combine(Work, Name, Folder))
+        Next
+        Registry.SetValue(Key, "", "[Occupied]")
+        Registry.SetValue(Key, "1", Name)
+        Registry.SetValue(Key, "2", Type)
+        Registry.SetValue(Key, "3", Source)
+        Registry.SetValue(Key, "4", Path.Combine(Work, Name, "archive"))
+        Registry.SetValue(Key, "11", Path.Combine(Work, Name, "backup"))
+        Registry.SetValue(Key, "5", Method)
+        Registry.SetValue(Key, "8", "High")
+        Registry.SetValue(Key, "9", If(Password Is Nothing, "None", "AES 256-bit"))
+        If Password IsNot Nothing Then Registry.SetValue(Key, "10", Form.AESEncrypt(Password, "<AES-KEY>", "<AES-SALT>"))
+        Registry.SetValue(Key, "6", Schedule)
+        Registry.SetValue(Key, "7", Interval)
+    End Sub
+
+    Function Archives(ByVal Name As String, Optional ByVal Folder As String = "archive") As String()
+        Return Directory.GetFileSystemEntries(Path.Combine(Work, Name, Folder)).Select(Function(Entry) Path.GetFileName(Entry)).OrderBy(Function(Entry) Entry).ToArray()
+    End Function
+End Module
+
+''' <summary>
+''' Each test's form is closed as Exit closes it, and its timers stopped, when the test ends.
+''' </summary>
+Public MustInherit Class FormTest
+    Implements IDisposable
+    Protected Form As Global.MilestoneArchiver.MilestoneArchiver
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Form Is Nothing Then Exit Sub
+        Form.AutoArchive.Stop()
+        Form.StageTimer.Stop()
+        Form.FadeTimer.Stop()
+        Form.Item_Exit()
+        Form.AutoArchive.Stop()
+    End Sub
+
+    ''' <summary>
+    ''' Answers the next dialog that the program opens: Answer gets the dialog's form.
+    ''' </summary>
+    Protected Sub OnDialog(ByVal Answer As Action(Of Form))
+        Dim Watch As New Timer With {.Interval = 50}
+        AddHandler Watch.Tick, Sub()
+                                   Dim Dialog As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(Open) Open IsNot Form AndAlso Open.Modal)
+                                   If Dialog Is Nothing Then Exit Sub
+                                   Watch.Stop()
+                                   Try
+                                       Answer(Dialog)
+                                   Catch ex As Exception
+                                       File.AppendAllText("/tmp/dialog.txt", ex.ToString() & vbLf & String.Join(";", Controls(Dialog).Select(Function(C) C.GetType().Name & ":" & C.Text)))
+                                   End Try
+                               End Sub
+        Watch.Start()
+    End Sub
+
+    ''' <summary>
+    ''' Picks a top entry of the folder dialog ("Personal" is HOME) and presses OK.
+    ''' </summary>
+    Protected Shared Sub ChooseFolder(ByVal Dialog As Form, Optional ByVal Entry As String = "Personal")
+        Dim Tree As TreeView = Controls(Dialog).OfType(Of TreeView).First()
+        Tree.SelectedNode = Tree.Nodes(0).Nodes.Cast(Of TreeNode).First(Function(Node) Node.Text = Entry)
+        Controls(Dialog).OfType(Of Button).First(Function(Button) Button.Text = "OK").PerformClick()
+    End Sub
+
+    ''' <summary>
+    ''' Clicks a stage label as a user does and waits for its page.
+    ''' </summary>
+    Protected Sub OpenStage(ByVal Label As Object, ByVal Page As Panel)
+        Form.Stage_Transition(Label, Click())
+        Assert.True(WaitFor(Function() Not Form.StageTimer.Enabled AndAlso Page.Visible))
+    End Sub
+
+    Protected Shared Function Controls(ByVal Parent As Control) As IEnumerable(Of Control)
+        Return Parent.Controls.Cast(Of Control).SelectMany(Function(Child) {Child}.Concat(Controls(Child)))
+    End Function
+End Class
