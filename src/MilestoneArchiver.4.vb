@@ -467,7 +467,8 @@ EH2:
                     ' Shown only while SLC_Thread exists and has not stopped. It is moved to index
                     ' 1, just under Show / Hide, and its check mark comes from SLC_Shutdown, which
                     ' defaults to 0.
-                    Me.MA_ContextMenu.MenuItems.Add("Shutdown", AddressOf SLC_ShutdownMI).Name = "SLC_ShutdownMI"
+                    ' Added at index 1 directly: Mono's MenuItem.Index setter does not move the item.
+                    Me.MA_ContextMenu.MenuItems.Add(1, New MenuItem("Shutdown", AddressOf SLC_ShutdownMI) With {.Name = "SLC_ShutdownMI"})
                     With Me.MA_ContextMenu.MenuItems("SLC_ShutdownMI")
                         .Index = 1
                         .Checked = Registry.GetValue(ConfigSTR, "SLC_Shutdown", 0)

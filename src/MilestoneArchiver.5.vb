@@ -379,7 +379,7 @@ All_Thread_Aborted:
         ' minus one; otherwise the file count plus one is returned. With 4 files present,
         ' TotalLocalFiles is 5, numbers 1 to 3 are probed, and 5 is returned if all of them are
         ' taken.
-        Dim TotalLocalFiles As Integer = FileIO.FileSystem.GetFiles(SaveLocation).Count + 1
+        Dim TotalLocalFiles As Integer = FileIO.FileSystem.GetFiles(SaveLocation).Count + FileIO.FileSystem.GetDirectories(SaveLocation).Count + 1
         If SaveLocation.EndsWith("\") = False Then
             SaveLocation &= "\"
         End If
@@ -498,12 +498,17 @@ All_Thread_Aborted:
     End Sub
     ''' <summary>
     ''' Archives one slot on a thread named for the caller, then suspends the caller until
-    ''' Create_Archive resumes it.
+    ''' Create_Archive resumes it. The archive starts only once the caller is suspended, so that
+    ''' a quick archive cannot end before there is anything to resume.
     ''' </summary>
     Private Sub Archive_Slot(ByVal Slot As String, ByVal Caller As String)
         Control.CheckForIllegalCrossThreadCalls = False
         Dim Archival_Thread As New Thread(AddressOf Create_Archive) With {.Name = Caller}
-        Archival_Thread.Start(Slot)
+        Dim Waiting As Thread = Thread.CurrentThread
+        ThreadPool.QueueUserWorkItem(Sub()
+                                         Do Until Waiting.ThreadState = Threading.ThreadState.Suspended : Thread.Sleep(1) : Loop
+                                         Archival_Thread.Start(Slot)
+                                     End Sub)
         Thread.CurrentThread.Suspend()
     End Sub
     Private Sub IND_Arch(ByVal Slot As Object)
@@ -529,7 +534,7 @@ All_Thread_Aborted:
             Archive_Slot(Slot, "_happy")
         Next
         MA_NotificationIcon.Icon = My.Resources.Ebony_Ivory
-        If CBool(Registry.GetValue(ConfigSTR, "SLC_Shutdown", 0)) Then Process.Start("shutdown.exe", "-s -t 00")
+        If CBool(Registry.GetValue(ConfigSTR, "SLC_Shutdown", 0)) Then Process.Start("shutdown", "-s -t 00")
     End Sub
 #End Region
 

@@ -35,6 +35,21 @@ Module Host
         Return Form
     End Function
 
+    ''' <summary>
+    ''' Mono keeps registry writes in memory until the process ends; this writes them out for a
+    ''' program started by a test.
+    ''' </summary>
+    Sub SaveRegistry(Optional ByVal Key As RegistryKey = Nothing)
+        If Key Is Nothing Then
+            SaveRegistry(Registry.LocalMachine.OpenSubKey("SOFTWARE\Pelronor"))
+            Key = Registry.CurrentUser.OpenSubKey("Software\Pelronor")
+        End If
+        Key.Flush()
+        For Each Name As String In Key.GetSubKeyNames()
+            SaveRegistry(Key.OpenSubKey(Name))
+        Next
+    End Sub
+
     Function WaitFor(ByVal Condition As Func(Of Boolean), Optional ByVal Seconds As Double = 15) As Boolean
         Dim Deadline As Date = Now.AddSeconds(Seconds)
         Do Until Condition()
