@@ -580,6 +580,8 @@ err_catch:
                 .Location = New Point(0, 36)
                 .Size = New Size(319, 72)
                 Me.Controls.Add(Stage4_Panel)
+                ' Mono's DateTimePicker has no Text until its handle exists, and these start hidden.
+                For Each Picker As DateTimePicker In {MinuteInt, HourInt, TimeInt, TimeInt2, MonthInt} : Picker.Handle.ToString() : Next
 
             End With
         Else

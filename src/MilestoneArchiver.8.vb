@@ -7,7 +7,9 @@ Partial Public Class MilestoneArchiver
 
     Protected Friend Sub AutoArch(Optional ByVal sender As Object = Nothing, Optional ByVal e As EventArgs = Nothing)
         On Error Resume Next
-        Stage4_AutoArch_Timer.Start()
+        ' An interval change (the event's sender) only starts the resize to its height; the timer's
+        ' Tick runs the rest once it is there.
+        If sender IsNot Nothing Then Stage4_AutoArch_Timer.Start() : Exit Sub
         ' 108 is the Stage 4 height with no schedule and 144 the height with one. Any other height
         ' leaves the controls untouched.
         If Me.ClientSize.Height = 108 Then

@@ -1,5 +1,3 @@
-Imports System.Security.Cryptography
-
 Public Class ArchiveTests
     Inherits FormTest
 
@@ -20,31 +18,6 @@ Public Class ArchiveTests
         Return Form.MA_NotificationIcon.Icon.ToBitmap().GetPixel(8, 8)
     End Function
 
-    ''' <summary>
-    ''' The text of a zip's only entry, decrypted with WinZip AES-256 (CTR, PBKDF2-SHA1) and
-    ''' decompressed with BZip2, since DotNetZip cannot read that pair back.
-    ''' </summary>
-    Private Shared Function ReadAesBZip2(ByVal Archive As String, ByVal Password As String) As String
-        Dim Data As Byte() = File.ReadAllBytes(Archive)
-        Dim Start As Integer = 30 + BitConverter.ToUInt16(Data, 26) + BitConverter.ToUInt16(Data, 28)
-        Dim Size As Integer = BitConverter.ToInt32(Data, 18)
-        Dim Keys As Byte() = New Rfc2898DeriveBytes(Password, Data.Skip(Start).Take(16).ToArray(), 1000).GetBytes(66)
-        Assert.Equal(Keys.Skip(64).Take(2), Data.Skip(Start + 16).Take(2))
-        Dim Plain As Byte() = Data.Skip(Start + 18).Take(Size - 28).ToArray()
-        Dim Engine = Aes.Create()
-        Engine.Mode = CipherMode.ECB : Engine.Padding = PaddingMode.None : Engine.Key = Keys.Take(32).ToArray()
-        For Block As Integer = 0 To (Plain.Length - 1) \ 16
-            Dim Counter(15) As Byte
-            BitConverter.GetBytes(CLng(Block + 1)).CopyTo(Counter, 0)
-            Dim Stream As Byte() = Engine.CreateEncryptor().TransformFinalBlock(Counter, 0, 16)
-            For i As Integer = Block * 16 To Math.Min(Plain.Length, Block * 16 + 16) - 1
-                Plain(i) = Plain(i) Xor Stream(i - Block * 16)
-            Next
-        Next
-        Using Reader As New StreamReader(New Ionic.BZip2.BZip2InputStream(New MemoryStream(Plain)))
-            Return Reader.ReadToEnd()
-        End Using
-    End Function
 
     <Fact>
     Public Sub TheArchiveMenuNamesTheSlotsAndArchivesTheClickedOneUnderTheNextNumber()

@@ -1,3 +1,4 @@
+Imports System.Security.Cryptography
 Imports System.Reflection
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
@@ -102,6 +103,32 @@ Module Host
         Registry.SetValue(Key, "7", Interval)
     End Sub
 
+    ''' <summary>
+    ''' The text of a zip's only entry, decrypted with WinZip AES-256 (CTR, PBKDF2-SHA1) and
+    ''' decompressed with BZip2, since DotNetZip cannot read that pair back.
+    ''' </summary>
+    Function ReadAesBZip2(ByVal Archive As String, ByVal Password As String) As String
+        Dim Data As Byte() = File.ReadAllBytes(Archive)
+        Dim Start As Integer = 30 + BitConverter.ToUInt16(Data, 26) + BitConverter.ToUInt16(Data, 28)
+        Dim Size As Integer = BitConverter.ToInt32(Data, 18)
+        Dim Keys As Byte() = New Rfc2898DeriveBytes(Password, Data.Skip(Start).Take(16).ToArray(), 1000).GetBytes(66)
+        Assert.Equal(Keys.Skip(64).Take(2), Data.Skip(Start + 16).Take(2))
+        Dim Plain As Byte() = Data.Skip(Start + 18).Take(Size - 28).ToArray()
+        Dim Engine = Aes.Create()
+        Engine.Mode = CipherMode.ECB : Engine.Padding = PaddingMode.None : Engine.Key = Keys.Take(32).ToArray()
+        For Block As Integer = 0 To (Plain.Length - 1) \ 16
+            Dim Counter(15) As Byte
+            BitConverter.GetBytes(CLng(Block + 1)).CopyTo(Counter, 0)
+            Dim Stream As Byte() = Engine.CreateEncryptor().TransformFinalBlock(Counter, 0, 16)
+            For i As Integer = Block * 16 To Math.Min(Plain.Length, Block * 16 + 16) - 1
+                Plain(i) = Plain(i) Xor Stream(i - Block * 16)
+            Next
+        Next
+        Using Reader As New StreamReader(New Ionic.BZip2.BZip2InputStream(New MemoryStream(Plain)))
+            Return Reader.ReadToEnd()
+        End Using
+    End Function
+
     Function Archives(ByVal Name As String, Optional ByVal Folder As String = "archive") As String()
         Return Directory.GetFileSystemEntries(Path.Combine(Work, Name, Folder)).Select(Function(Entry) Path.GetFileName(Entry)).OrderBy(Function(Entry) Entry).ToArray()
     End Function
@@ -113,8 +140,10 @@ End Module
 Public MustInherit Class FormTest
     Implements IDisposable
     Protected Form As Global.MilestoneArchiver.MilestoneArchiver
+    Private DialogError As Exception
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        If DialogError IsNot Nothing Then Throw New Exception("The dialog was not answered", DialogError)
         If Form Is Nothing Then Exit Sub
         Form.AutoArchive.Stop()
         Form.StageTimer.Stop()
@@ -135,7 +164,8 @@ Public MustInherit Class FormTest
                                    Try
                                        Answer(Dialog)
                                    Catch ex As Exception
-                                       File.AppendAllText("/tmp/dialog.txt", ex.ToString() & vbLf & String.Join(";", Controls(Dialog).Select(Function(C) C.GetType().Name & ":" & C.Text)))
+                                       DialogError = ex
+                                       Dialog.Close()
                                    End Try
                                End Sub
         Watch.Start()
