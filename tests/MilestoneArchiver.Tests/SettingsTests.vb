@@ -102,7 +102,8 @@ Public Class SettingsTests
         Dim Pickers As String() = {"MinuteInt", "HourInt", "TimeInt", "WeekInt", "MonthInt"}
         For Index As Integer = 1 To 5
             Interval.SelectedIndex = Index
-            Assert.True(WaitFor(Function() Form.ClientSize.Height = 144 AndAlso Field(Pickers(Index - 1)).Visible AndAlso Not Form.Stage4_AutoArch_Timer.Enabled), "Interval " & Index & " " & Form.ClientSize.Height & " " & String.Join(",", Pickers.Select(Function(P) Field(P).Visible)))
+            Dim Picker As String = Pickers(Index - 1)
+            Assert.True(WaitFor(Function() Form.ClientSize.Height = 144 AndAlso Field(Picker).Visible AndAlso Not Form.Stage4_AutoArch_Timer.Enabled))
             Assert.Equal(1, Pickers.Count(Function(Other) Field(Other).Visible))
             Assert.Equal(Interval.Text, Registry.GetValue(Slot, "6", Nothing))
             Assert.Equal({"15", "03", "12:00", "Sun 12:00", "15 12:00"}(Index - 1), Registry.GetValue(Slot, "7", Nothing))
