@@ -519,7 +519,8 @@ All_Thread_Aborted:
     Private Sub ALL_Arch()
         MA_NotificationIcon.Icon = My.Resources.busyIco
         For i As Integer = 1 To 15
-            If Registry.GetValue(RegSTR & "Slot : " & Format(i, "00"), "", Nothing) = "[Occupied]" Then Archive_Slot("Slot : " & Format(i, "00"), "_+")
+            Dim Slot As String = "Slot : " & Format(i, "00")
+            If Registry.GetValue(RegSTR & Slot, "", Nothing) = "[Occupied]" Then Archive_Slot(Slot, "_+")
         Next
         MA_NotificationIcon.Icon = My.Resources.Ebony_Ivory
     End Sub

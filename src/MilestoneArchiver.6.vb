@@ -52,9 +52,7 @@ Partial Public Class MilestoneArchiver
             .Text &= "Auto-Archive: " & AutArch & vbNewLine & vbNewLine
             .Text &= "  Auto-Archive Interval: " & AutArchInt & vbNewLine
         End With
-        ' Mono's DomainUpDown keeps a stale selection and item text after Items.Clear, so the
-        ' selection is dropped and the items removed one by one.
-        ExtractItems.SelectedIndex = -1 : Do While ExtractItems.Items.Count > 0 : ExtractItems.Items.RemoveAt(0) : Loop
+        Clear_ExtractItems()
         ' AndAlso keeps OpenSubKey from running when the key is missing, where it would return
         ' Nothing.
         If RegKeyExists("Software\Pelronor\Milestone Archiver", sender.Text) AndAlso Registry.CurrentUser.OpenSubKey("Software\Pelronor\Milestone Archiver\" & sender.Text).ValueCount > 0 Then
@@ -276,6 +274,15 @@ ResetExtractPanel:
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Mono's DomainUpDown keeps a stale selection and item text after Items.Clear, so the
+    ''' selection is dropped and the items removed one by one.
+    ''' </summary>
+    Private Sub Clear_ExtractItems()
+        ExtractItems.SelectedIndex = -1
+        Do While ExtractItems.Items.Count > 0 : ExtractItems.Items.RemoveAt(0) : Loop
+    End Sub
+
     Private Sub Archive_Navigation(ByVal sender As System.Object, ByVal e As System.EventArgs)
         ' Errors such as no selection or an unreadable file are ignored.
         On Error Resume Next
@@ -290,7 +297,7 @@ ResetExtractPanel:
     Private Sub Update_ExtractItems(ByVal Slot As String, Optional ByVal Clear_First As Boolean = True)
         ' Any error is shown in a message box and the rest is skipped.
         On Error GoTo Skip
-        If Clear_First Then ExtractItems.SelectedIndex = -1 : Do While ExtractItems.Items.Count > 0 : ExtractItems.Items.RemoveAt(0) : Loop
+        If Clear_First Then Clear_ExtractItems()
         tempExtractItems_List.Clear()
         ExtractItems_List.Clear()
 
