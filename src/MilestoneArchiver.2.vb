@@ -172,8 +172,11 @@ Partial Public Class MilestoneArchiver
                 .TabStop = False
                 .Tag = "Stage I"
                 .Visible = False
-                AddHandler .SelectedItemChanged, AddressOf Archive_Navigation
-                AddHandler .KeyUp, AddressOf Control_KeyUp
+                ' The hidden list is filled and reset with each slot; its changes show details
+                ' only while it is shown, so the slot's summary stays.
+                AddHandler .SelectedItemChanged, Sub(Item, Args) If ExtractItems.Visible Then Archive_Navigation(Item, Args)
+                ' Mono's DomainUpDown raises KeyDown but never KeyUp, so Esc is taken on KeyDown.
+                AddHandler .KeyDown, AddressOf Control_KeyUp
                 AddHandler .Enter, AddressOf Slot_Select_Change
                 AddHandler .Leave, AddressOf Validate_Leave
             End With

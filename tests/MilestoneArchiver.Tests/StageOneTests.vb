@@ -23,9 +23,10 @@ Public Class StageOneTests
     End Sub
 
     <Fact>
-    Public Sub ChoosingASlotShowsItsSummary()
-        OpenStageOne(0, "Alpha", "File", "Zip", "Beta", "Folder", "None")
+    Public Sub ChoosingASlotShowsItsSummaryAlsoWhenItHasArchives()
+        OpenStageOne(1, "Alpha", "File", "Zip", "Beta", "Folder", "None")
         Assert.Contains("Project Name: Alpha", Form.Select_SlotLB.Text)
+        Assert.True(Member(Form, "ExtractBTN").Enabled)
         Form.Select_Slot.SelectedIndex = 1
         Assert.Equal("Slot : 02", Form.CurrentSlot)
         Assert.Contains("Project Name: Beta", Form.Select_SlotLB.Text)
@@ -55,8 +56,9 @@ Public Class StageOneTests
         Assert.Contains("Archive Name:      Alpha-1", Form.Select_SlotLB.Text)
         Assert.Contains(".../backup", Form.Select_SlotLB.Text)
         Assert.Contains("Zip Archive", Form.Select_SlotLB.Text)
-        Press("ExtractBTN", MouseButtons.Right)
+        Invoke(Form.ExtractItems, "OnKeyDown", New KeyEventArgs(Keys.Escape))
         Assert.False(Form.ExtractItems.Visible)
+        Assert.Contains("Project Name: Alpha", Form.Select_SlotLB.Text)
     End Sub
 
     <Fact>
@@ -108,7 +110,9 @@ Public Class StageOneTests
         Assert.True(Member(Form, "DeleteBTN").Link)
         Press("DeleteBTN")
         Assert.Equal({"Alpha-1.txt.gz"}, Archives("Alpha"))
+        Assert.Contains("Archive Name:      Alpha-1", Form.Select_SlotLB.Text)
         Press("ExtractBTN", MouseButtons.Right)
+        Assert.Contains("Project Name: Alpha", Form.Select_SlotLB.Text)
         Press("DeleteBTN")
         Press("DeleteBTN")
         ' Validate_Stage makes the slot's key again, empty.
