@@ -334,40 +334,40 @@ All_Thread_Aborted:
         ' slot key.
         Select Case Threading.Thread.CurrentThread.Name
             Case "_happy"
-                MA_NotificationIcon.Icon = My.Resources.busyIco_failed
+                OnTray(Sub() MA_NotificationIcon.Icon = My.Resources.busyIco_failed)
                 If tempLoadArray(0) <> Nothing Then
-                    MA_NotificationIcon.ShowBalloonTip(5000, "", tempLoadArray(0) & " - Archive Failed", ToolTipIcon.None)
+                    OnTray(Sub() MA_NotificationIcon.ShowBalloonTip(5000, "", tempLoadArray(0) & " - Archive Failed", ToolTipIcon.None))
                 Else
-                    MA_NotificationIcon.ShowBalloonTip(2000, "", Slot & " - Archive Failed", ToolTipIcon.None)
+                    OnTray(Sub() MA_NotificationIcon.ShowBalloonTip(2000, "", Slot & " - Archive Failed", ToolTipIcon.None))
                 End If
                 Threading.Thread.Sleep(2000)
-                MA_NotificationIcon.Icon = My.Resources.busyIco
+                OnTray(Sub() MA_NotificationIcon.Icon = My.Resources.busyIco)
                 Threading.Thread.Sleep(1000)
                 If SLC_Thread.ThreadState = Threading.ThreadState.Suspended Then
                     SLC_Thread.Resume()
                 End If
             Case "_--"
-                MA_NotificationIcon.Icon = My.Resources.busyIco_failed
+                OnTray(Sub() MA_NotificationIcon.Icon = My.Resources.busyIco_failed)
                 If tempLoadArray(0) <> Nothing Then
-                    MA_NotificationIcon.ShowBalloonTip(5000, "", tempLoadArray(0) & " - Archive Failed", ToolTipIcon.None)
+                    OnTray(Sub() MA_NotificationIcon.ShowBalloonTip(5000, "", tempLoadArray(0) & " - Archive Failed", ToolTipIcon.None))
                 Else
-                    MA_NotificationIcon.ShowBalloonTip(2000, "", Slot & " - Archive Failed", ToolTipIcon.None)
+                    OnTray(Sub() MA_NotificationIcon.ShowBalloonTip(2000, "", Slot & " - Archive Failed", ToolTipIcon.None))
                 End If
                 Threading.Thread.Sleep(2000)
-                MA_NotificationIcon.Icon = My.Resources.busyIco
+                OnTray(Sub() MA_NotificationIcon.Icon = My.Resources.busyIco)
                 Threading.Thread.Sleep(1000)
                 If IND_Thread.ThreadState = Threading.ThreadState.Suspended Then
                     IND_Thread.Resume()
                 End If
             Case "_+"
-                MA_NotificationIcon.Icon = My.Resources.busyIco_failed
+                OnTray(Sub() MA_NotificationIcon.Icon = My.Resources.busyIco_failed)
                 If tempLoadArray(0) <> Nothing Then
-                    MA_NotificationIcon.ShowBalloonTip(5000, "", tempLoadArray(0) & " - Archive Failed", ToolTipIcon.None)
+                    OnTray(Sub() MA_NotificationIcon.ShowBalloonTip(5000, "", tempLoadArray(0) & " - Archive Failed", ToolTipIcon.None))
                 Else
-                    MA_NotificationIcon.ShowBalloonTip(2000, "", Slot & " - Archive Failed", ToolTipIcon.None)
+                    OnTray(Sub() MA_NotificationIcon.ShowBalloonTip(2000, "", Slot & " - Archive Failed", ToolTipIcon.None))
                 End If
                 Threading.Thread.Sleep(2000)
-                MA_NotificationIcon.Icon = My.Resources.busyIco
+                OnTray(Sub() MA_NotificationIcon.Icon = My.Resources.busyIco)
                 Threading.Thread.Sleep(1000)
                 If ALL_Thread.ThreadState = Threading.ThreadState.Suspended Then
                     ALL_Thread.Resume()
@@ -511,18 +511,25 @@ All_Thread_Aborted:
                                      End Sub)
         Thread.CurrentThread.Suspend()
     End Sub
+    ''' <summary>
+    ''' Makes a tray change on the thread that runs the message loop, which the archive threads
+    ''' wait for: Mono's NotifyIcon is not safe to change from another thread.
+    ''' </summary>
+    Private Sub OnTray(ByVal Change As MethodInvoker)
+        Invoke(Change)
+    End Sub
     Private Sub IND_Arch(ByVal Slot As Object)
-        MA_NotificationIcon.Icon = My.Resources.busyIco
+        OnTray(Sub() MA_NotificationIcon.Icon = My.Resources.busyIco)
         Archive_Slot(Slot, "_--")
-        MA_NotificationIcon.Icon = My.Resources.Ebony_Ivory
+        OnTray(Sub() MA_NotificationIcon.Icon = My.Resources.Ebony_Ivory)
     End Sub
     Private Sub ALL_Arch()
-        MA_NotificationIcon.Icon = My.Resources.busyIco
+        OnTray(Sub() MA_NotificationIcon.Icon = My.Resources.busyIco)
         For i As Integer = 1 To 15
             Dim Slot As String = "Slot : " & Format(i, "00")
             If Registry.GetValue(RegSTR & Slot, "", Nothing) = "[Occupied]" Then Archive_Slot(Slot, "_+")
         Next
-        MA_NotificationIcon.Icon = My.Resources.Ebony_Ivory
+        OnTray(Sub() MA_NotificationIcon.Icon = My.Resources.Ebony_Ivory)
     End Sub
     ''' <summary>
     ''' Archives the remembered selection, then shuts the computer down when SLC_Shutdown is set.
@@ -530,11 +537,11 @@ All_Thread_Aborted:
     Private Sub SLC_Arch()
         ArchRemember_STR = Registry.GetValue(ConfigSTR, "ArchRemember", "")
         SLC = ArchRemember_STR.Split(New String() {ChrCon}, StringSplitOptions.RemoveEmptyEntries)
-        MA_NotificationIcon.Icon = My.Resources.busyIco
+        OnTray(Sub() MA_NotificationIcon.Icon = My.Resources.busyIco)
         For Each Slot As String In SLC
             Archive_Slot(Slot, "_happy")
         Next
-        MA_NotificationIcon.Icon = My.Resources.Ebony_Ivory
+        OnTray(Sub() MA_NotificationIcon.Icon = My.Resources.Ebony_Ivory)
         If CBool(Registry.GetValue(ConfigSTR, "SLC_Shutdown", 0)) Then Process.Start("shutdown", "-s -t 00")
     End Sub
 #End Region

@@ -177,6 +177,9 @@ Partial Public Class MilestoneArchiver
 
         AddHandler MA_NotificationIcon.MouseClick, AddressOf Control_MouseClick
         AddHandler MA_NotificationIcon.DoubleClick, AddressOf Visibility
+        ' OnTray hands the archive threads' tray changes over through the form's handle, so it is
+        ' made here, also for a window that is never shown.
+        CreateHandle()
 
         Call Load_Notification()
         Call LoadRegKey()

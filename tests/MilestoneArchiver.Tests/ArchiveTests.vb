@@ -57,6 +57,8 @@ Public Class ArchiveTests
     Public Sub CommandLineSwitchesArchiveAtStart()
         Prepare()
         Registry.SetValue(RegSTR & "Config", "ArchRemember", "Slot : 01")
+        ' Started in the tray: the window is never shown.
+        Registry.SetValue(RegSTR, "Minimize", 1, RegistryValueKind.DWord)
         StartProgram("/indc_all", Function() Archives("Alpha").Length + Archives("Beta").Length + Archives("Gamma").Length = 3)
         StartProgram("/indc_BETA", Function() Archives("Beta").Length = 2)
         StartProgram("/indc_slc", Function() Archives("Alpha").Length = 2)
@@ -103,6 +105,8 @@ Public Class ArchiveTests
         File.Delete(Path.Combine(Work, "Beta", "source", "Beta.txt"))
         Form.IND_ArchiveMI("Slot : 02")
         Assert.True(WaitFor(Function() IconColor() = Color.FromArgb(178, 34, 34)))
+        ' Mono's tray is safe to change only on the thread of the message loop, this test's own.
+        Assert.True(WaitFor(Function() Application.OpenForms.Cast(Of Form).Any(Function(Open) Open.Text = "Beta - Archive Failed" AndAlso Not Open.InvokeRequired)))
         Assert.True(WaitFor(Function() Idle("IND_Thread")))
         Assert.Empty(Archives("Beta"))
         Assert.Equal(Color.FromArgb(60, 60, 60), IconColor())
