@@ -62,9 +62,12 @@ LeftClick:
         If Not FileIO.FileSystem.FileExists(FontSTR & "eurosti.ttf") Then ErrorTotal += 1
         If ErrorTotal > Nothing Then End
     End Sub
+    Private FontMemory As New List(Of IntPtr)
     ''' <summary>
     ''' Copies the bundled font bytes into unmanaged memory, because AddMemoryFont takes a pointer
-    ''' rather than an array. Any failure is swallowed, leaving the collection as built so far.
+    ''' rather than an array. The collection reads its font from that memory while it is in use,
+    ''' so the memory is kept in FontMemory and freed when the form is disposed. Any failure is
+    ''' swallowed, leaving the collection as built so far.
     ''' </summary>
     Public Sub LoadFont_Eurostile()
         Try
@@ -72,7 +75,7 @@ LeftClick:
             Dim fontMemPointer As IntPtr = Marshal.AllocCoTaskMem(My.Resources.Eurosti.Length)
             Marshal.Copy(My.Resources.Eurosti, 0, fontMemPointer, My.Resources.Eurosti.Length)
             PelronorFonts_Eurostile.AddMemoryFont(fontMemPointer, My.Resources.Eurosti.Length)
-            Marshal.FreeCoTaskMem(fontMemPointer)
+            FontMemory.Add(fontMemPointer)
         Catch ex As Exception
         End Try
     End Sub
@@ -113,8 +116,8 @@ LeftClick:
     Private Sub SevenZip_CompressFile(ByVal sourceFile As String, ByVal destinationFile As String)
         On Error GoTo RECOVR
         If Not FileIO.FileSystem.FileExists(sourceFile) Then Exit Sub
-        If Not File.Exists(CoreSTR & "7zW.dll") Then Exit Sub
-        Dim asmInstance As Assembly = Assembly.LoadFrom(CoreSTR & "7zW.dll")
+        If Not File.Exists(CoreSTR & "\7zW.dll") Then Exit Sub
+        Dim asmInstance As Assembly = Assembly.LoadFrom(CoreSTR & "\7zW.dll")
         Dim aType As Type = asmInstance.GetType("_7zW.Compression")
         aType.InvokeMember("LZMA_CompressFile", Reflection.BindingFlags.InvokeMethod, Type.DefaultBinder, "", New Object() {sourceFile, destinationFile})
         Exit Sub
@@ -128,8 +131,8 @@ RECOVR:
     Private Sub SevenZip_DecompressFile(ByVal sourceFile As String, ByVal destinationFile As String)
         On Error GoTo RECOVR
         If Not FileIO.FileSystem.FileExists(sourceFile) Then Exit Sub
-        If Not File.Exists(CoreSTR & "7zW.dll") Then Exit Sub
-        Dim asmInstance As Assembly = Assembly.LoadFrom(CoreSTR & "7zW.dll")
+        If Not File.Exists(CoreSTR & "\7zW.dll") Then Exit Sub
+        Dim asmInstance As Assembly = Assembly.LoadFrom(CoreSTR & "\7zW.dll")
         Dim aType As Type = asmInstance.GetType("_7zW.Compression")
         aType.InvokeMember("LZMA_DecompressFile", Reflection.BindingFlags.InvokeMethod, Type.DefaultBinder, "", New Object() {sourceFile, destinationFile})
         Exit Sub

@@ -40,9 +40,10 @@ Partial Public Class MilestoneArchiver
     Private Sub Nav_MouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         On Error Resume Next
         If e.Button = MouseButtons.Left Then 'Sets CurrentStage
-            ' A 36-high client area restarts the walk at stage 1 and makes that label clickable
-            ' again.
-            If Me.ClientSize.Height = 36 Then
+            ' A 36-high client area, or a greyed current stage (a right click greys every label
+            ' before the window has collapsed), restarts the walk at stage 1 and makes that label
+            ' clickable again.
+            If Me.ClientSize.Height = 36 OrElse Global_Panel.Controls(Nav_Current.Replace("Panel", "LB")).ForeColor = Color.DarkGray Then
                 Nav_Current = "Stage1_Panel"
                 Stage1_LB.ForeColor = AvailableStage_Clr
             End If

@@ -278,16 +278,17 @@ FurtherNavigation:
 
                 ' CreateGraphics draws outside the Paint cycle, so any repaint of the panel erases
                 ' the frame.
-                TryCast(Controls(Nav_Current), Panel).CreateGraphics.DrawRectangle(myPen, New Rectangle(.Location + New Size(1, 1), .Size - New Size(2, 2)))
+                Dim Canvas As Graphics = TryCast(Controls(Nav_Current), Panel).CreateGraphics
+                Canvas.DrawRectangle(myPen, New Rectangle(.Location + New Size(1, 1), .Size - New Size(2, 2)))
                 If sender IsNot ExtractItems Then
                     myPen.Color = Color.Goldenrod
                 Else
                     myPen.Color = Color.SkyBlue
                 End If
                 myPen.Width = 1
-                TryCast(Controls(Nav_Current), Panel).CreateGraphics.DrawRectangle(myPen, New Rectangle(.Location, .Size - New Size(2, 2)))
+                Canvas.DrawRectangle(myPen, New Rectangle(.Location, .Size - New Size(2, 2)))
 
-                myPen.Dispose()
+                myPen.Dispose() : Canvas.Dispose()
 
                 Select Case Nav_Current
                     Case "Stage1_Panel"
@@ -324,11 +325,12 @@ RaiseError:
             With CType(sender, Control)
                 .Region = New Region(New Rectangle(2, 2, .Width - 4, .Height - 4))
                 Dim myPen As Pen = New Pen(Color.DarkRed, 2)
-                TryCast(Controls(Nav_Current), Panel).CreateGraphics.DrawRectangle(myPen, New Rectangle(.Location + New Size(1, 1), .Size - New Size(2, 2)))
+                Dim Canvas As Graphics = TryCast(Controls(Nav_Current), Panel).CreateGraphics
+                Canvas.DrawRectangle(myPen, New Rectangle(.Location + New Size(1, 1), .Size - New Size(2, 2)))
                 myPen.Color = Color.Firebrick
                 myPen.Width = 1
-                TryCast(Controls(Nav_Current), Panel).CreateGraphics.DrawRectangle(myPen, New Rectangle(.Location, .Size - New Size(2, 2)))
-                myPen.Dispose()
+                Canvas.DrawRectangle(myPen, New Rectangle(.Location, .Size - New Size(2, 2)))
+                myPen.Dispose() : Canvas.Dispose()
 
                 Select Case Nav_Current
                     Case "Stage1_Panel"
@@ -494,11 +496,12 @@ Finish:
             With CType(sender, Control)
                 .Region = New Region(New Rectangle(2, 2, .Width - 4, .Height - 4))
                 Dim myPen = New Pen(Color.DarkRed, 2)
-                CType(Controls(Nav_Current), Panel).CreateGraphics.DrawRectangle(myPen, New Rectangle(.Location + New Size(1, 1), .Size - New Size(2, 2)))
+                Dim Canvas As Graphics = CType(Controls(Nav_Current), Panel).CreateGraphics
+                Canvas.DrawRectangle(myPen, New Rectangle(.Location + New Size(1, 1), .Size - New Size(2, 2)))
                 myPen.Color = Color.Firebrick
                 myPen.Width = 1
-                CType(Controls(Nav_Current), Panel).CreateGraphics.DrawRectangle(myPen, New Rectangle(.Location, .Size - New Size(2, 2)))
-                myPen.Dispose()
+                Canvas.DrawRectangle(myPen, New Rectangle(.Location, .Size - New Size(2, 2)))
+                myPen.Dispose() : Canvas.Dispose()
             End With
         End If
     End Sub

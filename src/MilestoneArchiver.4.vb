@@ -240,7 +240,7 @@ EH:
         If Me.Visible = True Then
             ' An error jumps to EH1 and skips the remaining hide steps.
             On Error GoTo EH1
-            Me.Visible = False : Me.CreateGraphics.Clear(Color.DimGray)
+            Me.Visible = False : With Me.CreateGraphics : .Clear(Color.DimGray) : .Dispose() : End With
             For Each item As Object In MyBase.Controls
                 If TypeOf item Is Panel Then
                     DirectCast(item, Object).Enabled = False

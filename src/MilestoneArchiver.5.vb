@@ -128,11 +128,11 @@ Partial Public Class MilestoneArchiver
                                 ' a date: "1" means this month's archive is done.
                                 Dim ArchiveString As String = Registry.GetValue(RegSTR & "\" & SlotToLoad, "7", "15 12:00")
                                 If ArchiveString.Length = 8 Then
-                                    ' Once the configured day has passed, the flag is reset to "0"
-                                    ' so next month's run can fire. On day 6 with "05 09:30", the
-                                    ' flag goes back to "0".
+                                    ' Once the configured day is over, the flag is reset to "0" so
+                                    ' next month's run can fire. On day 6 with "05 09:30", or on
+                                    ' the 1st with "31 09:30", the flag goes back to "0".
                                     If Registry.GetValue(RegSTR & "\" & SlotToLoad, "7.5", 0) = 1 Then
-                                        If DateTime.Now.Day > ArchiveString.Substring(0, 2) Then
+                                        If DateTime.Now.Day <> ArchiveString.Substring(0, 2) Then
                                             Registry.SetValue(RegSTR & "\" & SlotToLoad, "7.5", "0", RegistryValueKind.String)
                                         End If
                                         Continue For
@@ -376,9 +376,9 @@ All_Thread_Aborted:
     End Sub
     Private Function GetSequenceNo(ByVal Slot As String, ByVal SaveLocation As String, ByVal FileName As String) As String
         ' The first number from 1 upward that is unused is taken, probing up to the file count
-        ' minus one; otherwise the file count plus one is returned. With 4 files present,
-        ' TotalLocalFiles is 5, numbers 1 to 3 are probed, and 5 is returned if all of them are
-        ' taken.
+        ' minus one; otherwise the file count plus one, or the first unused number above it, is
+        ' returned. With 4 files present, TotalLocalFiles is 5, numbers 1 to 3 are probed, and 5
+        ' is returned if all of them are taken.
         Dim TotalLocalFiles As Integer = FileIO.FileSystem.GetFiles(SaveLocation).Count + FileIO.FileSystem.GetDirectories(SaveLocation).Count + 1
         If SaveLocation.EndsWith("\") = False Then
             SaveLocation &= "\"
@@ -421,6 +421,9 @@ All_Thread_Aborted:
                 Return i
             End If
         Next
+        Do While File.Exists(IteratedPath & TotalLocalFiles & Extension) Or Directory.Exists(IteratedPath & TotalLocalFiles)
+            TotalLocalFiles += 1
+        Loop
         Return TotalLocalFiles
     End Function
     Protected Friend Sub Induce_Archive()
@@ -431,10 +434,11 @@ All_Thread_Aborted:
             AutoArchive.Stop()
             InduceArchive_Background.RunWorkerAsync()
             If MA_ContextMenu.MenuItems.ContainsKey("Item_SusArchive") Then
+                ' A suspended auto-archive stays stopped.
                 If Not MA_ContextMenu.MenuItems("Item_SusArchive").Checked Then
                     AutoArchive.Start()
                 Else
-                    AutoArchive.Start()
+                    AutoArchive.Stop()
                 End If
             End If
         Else

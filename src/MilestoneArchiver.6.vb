@@ -244,8 +244,8 @@ ResetExtractPanel:
 
     Private Sub Extract_Password(ByVal File_Location As String, ByVal Save_Location As String, Optional ByVal Password As String = Nothing)
         Try
-            ' Errors reading the archive, such as a missing or corrupt file, are swallowed and
-            ' nothing is shown.
+            ' Errors reading the archive, such as a missing or corrupt file, are shown in a
+            ' message box.
             Using Archive As Zip.ZipFile = Zip.ZipFile.Read(File_Location)
                 Dim e As Zip.ZipEntry
                 For Each e In Archive
@@ -263,6 +263,7 @@ ResetExtractPanel:
                             Threading.Thread.Sleep(150)
                             Stage1_EPanel(2)
                         Catch ex As Exception
+                            MsgBox(ex.Message)
                         End Try
                     Else
                         e.Extract(Save_Location, Zip.ExtractExistingFileAction.OverwriteSilently)
@@ -270,7 +271,7 @@ ResetExtractPanel:
                 Next
             End Using
         Catch exp As Exception
-
+            MsgBox(exp.Message)
         End Try
     End Sub
 
@@ -365,15 +366,15 @@ Skip:
                 NFO_Extension = NFO.Extension
         End Select
         ' 1024 ^ 2 is 1,048,576; e.g. 1,572,864 bytes shows "1.50MB" and 2,048 bytes "2.00KB".
-        ' CInt raises OverflowException for files of 2,147,483,648 bytes or more.
+        ' CLng takes files of 2,147,483,648 bytes or more, which CInt cannot.
         If NFO_Size >= (1024 ^ 2) Then
-            NFO_Size = Format(CInt(NFO_Size) / (1024 ^ 2), "#,0.00")
+            NFO_Size = Format(CLng(NFO_Size) / (1024 ^ 2), "#,0.00")
             NFO_Size &= "MB"
         ElseIf NFO_Size >= 1024 Then
-            NFO_Size = Format(CInt(NFO_Size) / 1024, "#,0.00")
+            NFO_Size = Format(CLng(NFO_Size) / 1024, "#,0.00")
             NFO_Size &= "KB"
         Else
-            NFO_Size = Format(CInt(NFO_Size), "#,0.00")
+            NFO_Size = Format(CLng(NFO_Size), "#,0.00")
             NFO_Size &= "B"
         End If
 

@@ -173,7 +173,7 @@ Partial Public Class MilestoneArchiver
 
     Public Sub New()
         ' On first run the saved location is absent, so the window opens at 50, 50.
-        MyBase.New() : InitializeComponent() : Me.Location = New Point(CInt(Registry.GetValue(RegSTR & "\Intuition", "Location_X", 50)), CInt(Registry.GetValue(RegSTR & "\Intuition", "Location_Y", 50)))
+        MyBase.New() : InitializeComponent() : Me.Location = New Point(CInt(If(Registry.GetValue(RegSTR & "\Intuition", "Location_X", 50), 50)), CInt(If(Registry.GetValue(RegSTR & "\Intuition", "Location_Y", 50), 50)))
 
         AddHandler MA_NotificationIcon.MouseClick, AddressOf Control_MouseClick
         AddHandler MA_NotificationIcon.DoubleClick, AddressOf Visibility
@@ -251,17 +251,17 @@ Partial Public Class MilestoneArchiver
         Dim pen As New Pen(Brushes.DarkGray, 1.5) : Dim StartP, EndP As PointF
 
         If Stage1_LB.ForeColor = CurrentStage_Clr Then
-            StartP = New PointF(86, 33) : EndP = New PointF(86, 191) : Stage1_Panel.CreateGraphics.DrawLine(pen, StartP, EndP)
+            StartP = New PointF(86, 33) : EndP = New PointF(86, 191) : With Stage1_Panel.CreateGraphics : .DrawLine(pen, StartP, EndP) : .Dispose() : End With
         ElseIf Stage2_LB.ForeColor = CurrentStage_Clr Then
-            StartP = New PointF(121, 24) : EndP = New PointF(121, 101) : Stage2_Panel.CreateGraphics.DrawLine(pen, StartP, EndP)
+            StartP = New PointF(121, 24) : EndP = New PointF(121, 101) : With Stage2_Panel.CreateGraphics : .DrawLine(pen, StartP, EndP) : .Dispose() : End With
         ElseIf Stage3_LB.ForeColor = CurrentStage_Clr Then
-            StartP = New PointF(50, 32) : EndP = New PointF(275, 32) : Stage3_Panel.CreateGraphics.DrawLine(pen, StartP, EndP)
+            StartP = New PointF(50, 32) : EndP = New PointF(275, 32) : With Stage3_Panel.CreateGraphics : .DrawLine(pen, StartP, EndP) : .Dispose() : End With
         ElseIf Stage4_LB.ForeColor = CurrentStage_Clr Then
             ' The line's y position follows the two Stage 4 heights: 28 at 108 and 54 at 144.
             If Me.ClientSize.Height = 108 Then
-                StartP = New PointF(50, 28) : EndP = New PointF(269, 28) : Stage4_Panel.CreateGraphics.DrawLine(pen, StartP, EndP)
+                StartP = New PointF(50, 28) : EndP = New PointF(269, 28) : With Stage4_Panel.CreateGraphics : .DrawLine(pen, StartP, EndP) : .Dispose() : End With
             ElseIf Me.ClientSize.Height = 144 Then
-                StartP = New PointF(50, 54) : EndP = New PointF(269, 54) : Stage4_Panel.CreateGraphics.DrawLine(pen, StartP, EndP)
+                StartP = New PointF(50, 54) : EndP = New PointF(269, 54) : With Stage4_Panel.CreateGraphics : .DrawLine(pen, StartP, EndP) : .Dispose() : End With
             End If
         End If
 
@@ -306,7 +306,8 @@ Partial Public Class MilestoneArchiver
             ' The frame is drawn on Stage1_Panel in the control's coordinates, so the sender is
             ' expected to sit directly on that panel. A 2 px outer line is drawn first, then a 1
             ' px highlight.
-            Stage1_Panel.CreateGraphics.DrawRectangle(pen, New Rectangle(Control_Sender.Location + New Size(1, 1), Control_Sender.Size - New Size(2, 2)))
+            Dim Canvas As Graphics = Stage1_Panel.CreateGraphics
+            Canvas.DrawRectangle(pen, New Rectangle(Control_Sender.Location + New Size(1, 1), Control_Sender.Size - New Size(2, 2)))
 
             If Not sender Is ExtractItems And Not sender Is Stage1_EPassword Then
                 pen.Color = Color.Goldenrod
@@ -314,8 +315,8 @@ Partial Public Class MilestoneArchiver
                 pen.Color = Color.SkyBlue
             End If
 
-            pen.Width = 1 : Stage1_Panel.CreateGraphics.DrawRectangle(pen, New Rectangle(Control_Sender.Location, Control_Sender.Size - New Size(2, 2)))
-            pen.Dispose() : Control_Sender = Nothing
+            pen.Width = 1 : Canvas.DrawRectangle(pen, New Rectangle(Control_Sender.Location, Control_Sender.Size - New Size(2, 2)))
+            pen.Dispose() : Canvas.Dispose() : Control_Sender = Nothing
         End If
     End Sub
 #End Region
@@ -341,7 +342,7 @@ Partial Public Class MilestoneArchiver
         ' GetValue returns Nothing when the key itself is missing and only falls back to its
         ' default when just the value is missing. Creating the keys first lets the defaults below
         ' apply.
-        Registry.CurrentUser.CreateSubKey(CurrentUSR & "\Config") : Registry.CurrentUser.CreateSubKey(CurrentUSR & "\Intuition")
+        Registry.CurrentUser.CreateSubKey(CurrentUSR & "\Config").Close() : Registry.CurrentUser.CreateSubKey(CurrentUSR & "\Intuition").Close()
 
         BrowseDbl_Boo = CBool(Registry.GetValue(ConfigSTR, "BrowseDC", 0))
         NotifyTray_Boo = CBool(Registry.GetValue(ConfigSTR, "NotifyTray", 0))

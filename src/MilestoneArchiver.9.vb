@@ -350,7 +350,7 @@ Partial Public Class MilestoneArchiver
                 Stage3_Validity(0) = False
             End If
             ' A compression type of "none" skips the level and encryption checks. Among the
-            ' formats, folders accept only zip, while files accept bzip, zip and gzip.
+            ' formats, folders accept only zip, while files accept bzip, zip, gzip and 7zip.
             If ComType.ToLower = "none" Then
                 Stage3_Validity(0) = True
             Else

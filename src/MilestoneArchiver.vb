@@ -10,8 +10,8 @@ Partial Public Class MilestoneArchiver
 
 #Region "Global Declarations"
     ''' <summary>
-    ''' Releases the designer components only on an explicit dispose; the Finally makes sure the
-    ''' base form is disposed even if that throws.
+    ''' Releases the designer components only on an explicit dispose, and the font memory on any;
+    ''' the Finally makes sure the base form is disposed even if that throws.
     ''' </summary>
     <DebuggerNonUserCode()> _
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
@@ -19,6 +19,7 @@ Partial Public Class MilestoneArchiver
             If disposing AndAlso components IsNot Nothing Then
                 components.Dispose()
             End If
+            FontMemory.ForEach(AddressOf Runtime.InteropServices.Marshal.FreeCoTaskMem) : FontMemory.Clear()
         Finally
             MyBase.Dispose(disposing)
         End Try
@@ -186,8 +187,8 @@ Partial Public Class MilestoneArchiver
 #End Region
 
     ''' <summary>
-    ''' Any error jumps to L0 and leaves silently, so later steps, including the navigation reset
-    ''' and the fade, do not run.
+    ''' Any error jumps to L0, which shows it and leaves, so later steps, including the navigation
+    ''' reset and the fade, do not run.
     ''' </summary>
     Private Sub Load_Global()
         On Error GoTo L0
@@ -223,7 +224,7 @@ Partial Public Class MilestoneArchiver
                 ' fails, and the method ends at L0.
                 AddHandler TryCast(Nav_Left, Control).MouseClick, AddressOf Nav_MouseClick
                 AddHandler TryCast(Nav_Left, Control).MouseHover, AddressOf FadeStart
-                AddHandler TryCast(Nav_Left, Control).MouseLeave, AddressOf FadeStart
+                AddHandler TryCast(Nav_Left, Control).MouseLeave, AddressOf FadeStart_Hide
             End With
             ' The stage labels sit edge to edge, each starting where the last ends: 22+58=80,
             ' 80+81=161, 161+67=228, 228+68=296. They match the designer labels Label2 to Label5.
@@ -328,6 +329,7 @@ Partial Public Class MilestoneArchiver
         FadeStart(New Object, New EventArgs)
         Exit Sub
 L0:
+        MsgBox(ErrorToString)
     End Sub
 
     ''' <summary>

@@ -34,7 +34,7 @@ Namespace My
                         ' Strips the six-character "/indc_" prefix, so "/indc_Alpha" gives
                         ' "alpha", matched case-insensitively against each slot's value "1".
                         Dim Title As String = cmds(i).ToLower.Remove(0, 6)
-                        For i_0 As Integer = 1 To Microsoft.Win32.Registry.CurrentUser.OpenSubKey(My.Forms.MilestoneArchiver.CurrentUSR).SubKeyCount - 2
+                        For i_0 As Integer = 1 To 15
                             Dim slotcheck As String = "Slot : "
                             ' Slot names are zero-padded to two digits: 7 becomes "Slot : 07", 12
                             ' stays "Slot : 12".

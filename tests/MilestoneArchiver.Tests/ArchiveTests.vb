@@ -1,8 +1,9 @@
 Public Class ArchiveTests
     Inherits FormTest
 
-    Private Sub Prepare()
+    Private Sub Prepare(Optional ByVal CoreSTR As String = Nothing)
         Reset()
+        If CoreSTR IsNot Nothing Then Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Pelronor", "CoreSTR", CoreSTR)
         Form = Open()
         SaveProject(Form, 1, "Alpha", "File", "Zip", "secret")
         SaveProject(Form, 2, "Beta", "File", "GZip")
@@ -56,20 +57,24 @@ Public Class ArchiveTests
     <Fact>
     Public Sub CommandLineSwitchesArchiveAtStart()
         Prepare()
+        ' Slots 4 to 8 are empty: a title is looked for in every slot.
+        SaveProject(Form, 9, "Eta", "File", "GZip")
         Registry.SetValue(RegSTR & "Config", "ArchRemember", "Slot : 01")
         ' Started in the tray: the window is never shown.
         Registry.SetValue(RegSTR, "Minimize", 1, RegistryValueKind.DWord)
-        StartProgram("/indc_all", Function() Archives("Alpha").Length + Archives("Beta").Length + Archives("Gamma").Length = 3)
-        StartProgram("/indc_BETA", Function() Archives("Beta").Length = 2)
+        StartProgram("/indc_all", Function() Archives("Alpha").Length + Archives("Beta").Length + Archives("Gamma").Length + Archives("Eta").Length = 4)
+        StartProgram("/indc_ETA", Function() Archives("Eta").Length = 2)
         StartProgram("/indc_slc", Function() Archives("Alpha").Length = 2)
         Assert.Equal({"Alpha-1.zip", "Alpha-2.zip"}, Archives("Alpha"))
-        Assert.Equal({"Beta-1.txt.gz", "Beta-2.txt.gz"}, Archives("Beta"))
+        Assert.Equal({"Beta-1.txt.gz"}, Archives("Beta"))
         Assert.Equal({"Gamma-1"}, Archives("Gamma"))
+        Assert.Equal({"Eta-1.txt.gz", "Eta-2.txt.gz"}, Archives("Eta"))
     End Sub
 
     <Fact>
     Public Sub EachFormatReadsBackToTheOriginal()
-        Prepare()
+        ' The helper folder is named without a closing separator.
+        Prepare(Helper.TrimEnd("/"c))
         SaveProject(Form, 4, "Delta", "File", "BZip")
         SaveProject(Form, 5, "Epsilon", "File", "7Zip")
         SaveProject(Form, 6, "Zeta", "Folder", "Zip")
@@ -187,6 +192,10 @@ Public Class ArchiveTests
         Assert.True(WaitFor(Function() Archives("Epsilon").Length = 1))
         Assert.Equal("1", Registry.GetValue(Slot(5), "7.5", Nothing))
         Assert.Equal(1, Archives("Alpha").Length)
+        ' The flag clears on any day but the slot's own, also when that is the 31st.
+        Registry.SetValue(Slot(5), "7", "31 00:00")
+        Form.AutoArchive_Tick(Form.AutoArchive, EventArgs.Empty)
+        Assert.Equal(If(Now.Day = 31, "1", "0"), Registry.GetValue(Slot(5), "7.5", Nothing))
     End Sub
 
     <Fact>
@@ -201,6 +210,8 @@ Public Class ArchiveTests
         Assert.Equal("2", CStr(Number()))
         File.WriteAllText(Path.Combine(Folder, "Alpha-2.zip"), "")
         Assert.Equal("5", CStr(Number()))
+        File.Move(Path.Combine(Folder, "notes.txt"), Path.Combine(Folder, "Alpha-5.zip"))
+        Assert.Equal("6", CStr(Number()))
         Directory.CreateDirectory(Path.Combine(Work, "Gamma", "archive", "Gamma-1"))
         Assert.Equal("2", CStr(Invoke(Form, "GetSequenceNo", "Slot : 03", Path.Combine(Work, "Gamma", "archive"), "Gamma")))
     End Sub

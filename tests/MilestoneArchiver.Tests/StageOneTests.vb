@@ -59,6 +59,12 @@ Public Class StageOneTests
         Invoke(Form.ExtractItems, "OnKeyDown", New KeyEventArgs(Keys.Escape))
         Assert.False(Form.ExtractItems.Visible)
         Assert.Contains("Project Name: Alpha", Form.Select_SlotLB.Text)
+        Using Big As FileStream = File.Create(Path.Combine(Work, "Alpha", "backup", "Alpha-2.bz2"))
+            Big.SetLength(2048L * 1024 * 1024)
+        End Using
+        Press("ExtractBTN")
+        Form.ExtractItems.SelectedIndex = Form.ExtractItems.Items.IndexOf("/Alpha-2.bz2")
+        Assert.Contains("2,048.00MB", Form.Select_SlotLB.Text)
     End Sub
 
     <Fact>
@@ -75,6 +81,20 @@ Public Class StageOneTests
             Assert.Equal(File.ReadAllText(Path.Combine(Work, Name, "source", Name & ".txt")), File.ReadAllText(Extracted))
             Press("ExtractBTN", MouseButtons.Right)
         Next
+        ' A zip that cannot be read is reported.
+        File.WriteAllText(Path.Combine(Work, "Alpha", "archive", "Alpha-1.zip"), "not a zip")
+        Form.Select_Slot.SelectedIndex = 0
+        Press("ExtractBTN")
+        Dim Shown As String = Nothing
+        OnDialog(Sub(Dialog)
+                     ChooseFolder(Dialog)
+                     OnDialog(Sub(Box)
+                                  Shown = Box.GetType().Name
+                                  Box.Close()
+                              End Sub)
+                 End Sub)
+        Press("ExtractBTN")
+        Assert.Equal("MessageBoxForm", Shown)
     End Sub
 
     ''' <summary>

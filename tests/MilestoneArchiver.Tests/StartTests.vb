@@ -16,6 +16,25 @@ Public Class StartTests
     End Sub
 
     <Fact>
+    Public Sub AHelperThatDoesNotLoadIsReported()
+        Reset()
+        Dim Core As String = Path.Combine(Work, "core") & "/"
+        Directory.CreateDirectory(Core & "Resources/Fonts")
+        For Each Name As String In {"Launcher.exe", "7zW.dll", "Interop.IWshRuntimeLibrary.dll", "Resources/Fonts/eurosti.ttf"}
+            File.Copy(Helper & Name, Core & Name)
+        Next
+        File.WriteAllText(Core & "Cypher.dll", "not an assembly")
+        Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Pelronor", "CoreSTR", Core)
+        Dim Shown As String = Nothing
+        OnDialog(Sub(Box)
+                     Shown = Box.GetType().Name
+                     Box.Close()
+                 End Sub)
+        Form = Open()
+        Assert.Equal("MessageBoxForm", Shown)
+    End Sub
+
+    <Fact>
     Public Sub TheMinimizeSettingDecidesWhetherTheWindowShowsAtStart()
         For Each Setting As Integer() In {New Integer() {0, 1, 1}, New Integer() {1, 0, 0}, New Integer() {2, 0, 1}, New Integer() {2, 1, 0}}
             Reset()

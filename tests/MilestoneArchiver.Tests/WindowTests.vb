@@ -99,5 +99,9 @@ Public Class WindowTests
         Assert.All({Form.Stage1_LB, Form.Stage2_LB, Form.Stage3_LB, Form.Stage4_LB}, Sub(Label) Assert.Equal(Color.DarkGray, Label.ForeColor))
         Assert.False(Member(Form, "Stage2_Panel").Visible)
         Assert.True(WaitFor(Function() Form.Nav_Right.Visible))
+        ' A left click on a grey label before the collapse has ended opens Stage 1 again.
+        OpenStage(Form.Stage1_LB, Form.Stage1_Panel)
+        Form.Stage_Transition(Form.Stage1_LB, Click(MouseButtons.Right))
+        OpenStage(Form.Stage3_LB, Form.Stage1_Panel)
     End Sub
 End Class
