@@ -178,9 +178,9 @@ Partial Public Class MilestoneArchiver
             ' Any result other than Cancel takes the file name.
             If File_Dialog.ShowDialog <> Windows.Forms.DialogResult.Cancel Then
                 CType(sender, TextBox).Text = File_Dialog.FileName
-                ' Picking a new original path writes an empty string to the "7.5" value under the
-                ' current slot key. Archive and backup picks leave that value alone.
-                Registry.SetValue(RegSTR & CurrentSlot, "7.5", "")
+                ' Picking a new original path removes the "7.5" value under the current slot key,
+                ' as a rewrite of value 7 does. Archive and backup picks leave that value alone.
+                If RegValExists(CurrentUSR & CurrentSlot, "7.5") Then Registry.CurrentUser.OpenSubKey(CurrentUSR & CurrentSlot, True).DeleteValue("7.5")
             End If
 
             File_Dialog.Dispose()
@@ -201,7 +201,7 @@ Partial Public Class MilestoneArchiver
 
             If BF.ShowDialog = Windows.Forms.DialogResult.OK Then
                 CType(sender, TextBox).Text = BF.SelectedPath
-                Registry.SetValue(RegSTR & CurrentSlot, "7.5", "")
+                If RegValExists(CurrentUSR & CurrentSlot, "7.5") Then Registry.CurrentUser.OpenSubKey(CurrentUSR & CurrentSlot, True).DeleteValue("7.5")
             End If
 
             BF.Dispose()

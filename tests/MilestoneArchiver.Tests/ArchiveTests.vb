@@ -196,6 +196,17 @@ Public Class ArchiveTests
         Registry.SetValue(Slot(5), "7", "31 00:00")
         Form.AutoArchive_Tick(Form.AutoArchive, EventArgs.Empty)
         Assert.Equal(If(Now.Day = 31, "1", "0"), Registry.GetValue(Slot(5), "7.5", Nothing))
+        ' A new original picked on the Project Settings page lets a monthly slot run again.
+        Registry.SetValue(Slot(1), "6", "Monthly") : Registry.SetValue(Slot(1), "7", Format(Now.Day, "00") & " 00:00") : Registry.SetValue(Slot(1), "7.5", "1")
+        OpenStage(Form.Stage1_LB, Form.Stage1_Panel)
+        OpenStage(Form.Stage2_LB, Member(Form, "Stage2_Panel"))
+        OnDialog(Sub(Dialog)
+                     Controls(Dialog).OfType(Of ComboBox).First(Function(Box) Box.DropDownStyle = ComboBoxStyle.DropDown).Text = Registry.GetValue(Slot(2), "3", Nothing)
+                     Controls(Dialog).OfType(Of Button).First(Function(Button) Button.Text.Replace("&", "") = "Open").PerformClick()
+                 End Sub)
+        Invoke(Form, "Browse", Member(Form, "OrigDirTXT"), EventArgs.Empty)
+        Form.AutoArchive_Tick(Form.AutoArchive, EventArgs.Empty)
+        Assert.True(WaitFor(Function() Archives("Alpha").Length = 2))
     End Sub
 
     <Fact>
