@@ -392,7 +392,7 @@ All_Thread_Aborted:
                 If Registry.GetValue(RegSTR & Slot, 3, Nothing) = Nothing = False Then
                     Dim tempPath As String = Registry.GetValue(RegSTR & Slot, 3, Nothing)
                     If tempPath.Contains(".") Then
-                        Extension = tempPath.Substring(tempPath.LastIndexOf("."))
+                        Extension = FileIO.FileSystem.GetFileInfo(tempPath).Extension
                     End If
                     Select Case Registry.GetValue(RegSTR & Slot, 5, Nothing).ToString.ToLower
                         Case "bzip"

@@ -225,5 +225,11 @@ Public Class ArchiveTests
         Assert.Equal("6", CStr(Number()))
         Directory.CreateDirectory(Path.Combine(Work, "Gamma", "archive", "Gamma-1"))
         Assert.Equal("2", CStr(Invoke(Form, "GetSequenceNo", "Slot : 03", Path.Combine(Work, "Gamma", "archive"), "Gamma")))
+        ' A file without an extension, in a folder with a dot in its name, is archived as Beta-N.gz.
+        Registry.SetValue(RegSTR & "Slot : 02", "3", Path.Combine(Directory.CreateDirectory(Path.Combine(Work, "v1.0")).FullName, "notes"))
+        For Each Name As String In {"Beta-1.gz", "Beta-2.gz"}
+            File.WriteAllText(Path.Combine(Work, "Beta", "archive", Name), "")
+        Next
+        Assert.Equal("3", CStr(Invoke(Form, "GetSequenceNo", "Slot : 02", Path.Combine(Work, "Beta", "archive"), "Beta")))
     End Sub
 End Class
