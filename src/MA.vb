@@ -24,12 +24,10 @@ Public Module MA
     ''' </summary>
     Public Function RegKeyExists(ByVal Loc As String, ByVal SubKeyName As String) As Boolean
         On Error Resume Next
-        Dim Key As RegistryKey = Registry.CurrentUser.OpenSubKey(Loc)
-        Dim Hkey As String() = Key.GetSubKeyNames()
+        Dim Hkey As String() = Registry.CurrentUser.OpenSubKey(Loc).GetSubKeyNames()
         For Each value In Hkey
             If String.Equals(value, SubKeyName, StringComparison.OrdinalIgnoreCase) Then RegKeyExists = True
         Next
-        Key.Close()
         Return RegKeyExists
     End Function
 
@@ -38,18 +36,16 @@ Public Module MA
     ''' </summary>
     Public Function RegValExists(ByVal Loc As String, ByVal Val As String) As Boolean
         On Error Resume Next
-        Dim Key As RegistryKey = Registry.CurrentUser.OpenSubKey(Loc)
-        Dim Hkey As String() = Key.GetValueNames()
+        Dim Hkey As String() = Registry.CurrentUser.OpenSubKey(Loc).GetValueNames()
         For Each value In Hkey
             If value = Val Then
-                If Key.GetValue(Val, Nothing) = Nothing Then
+                If Registry.CurrentUser.OpenSubKey(Loc).GetValue(Val, Nothing) = Nothing Then
                     RegValExists = False
                 Else
                     RegValExists = True
                 End If
             End If
         Next
-        Key.Close()
         Return RegValExists
     End Function
 

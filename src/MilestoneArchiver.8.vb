@@ -342,7 +342,7 @@ Partial Public Class MilestoneArchiver
         ' GetValue returns Nothing when the key itself is missing and only falls back to its
         ' default when just the value is missing. Creating the keys first lets the defaults below
         ' apply.
-        Registry.CurrentUser.CreateSubKey(CurrentUSR & "\Config").Close() : Registry.CurrentUser.CreateSubKey(CurrentUSR & "\Intuition").Close()
+        Registry.CurrentUser.CreateSubKey(CurrentUSR & "\Config") : Registry.CurrentUser.CreateSubKey(CurrentUSR & "\Intuition")
 
         BrowseDbl_Boo = CBool(Registry.GetValue(ConfigSTR, "BrowseDC", 0))
         NotifyTray_Boo = CBool(Registry.GetValue(ConfigSTR, "NotifyTray", 0))
