@@ -24,8 +24,8 @@ Public Module MA
     ''' </summary>
     Public Function RegKeyExists(ByVal Loc As String, ByVal SubKeyName As String) As Boolean
         On Error Resume Next
-        Dim Hkey As String() = Registry.CurrentUser.OpenSubKey(Loc).GetSubKeyNames()
-        For Each value In Hkey
+        Dim SubKeyNames As String() = Registry.CurrentUser.OpenSubKey(Loc).GetSubKeyNames()
+        For Each value In SubKeyNames
             If String.Equals(value, SubKeyName, StringComparison.OrdinalIgnoreCase) Then RegKeyExists = True
         Next
         Return RegKeyExists
@@ -36,8 +36,8 @@ Public Module MA
     ''' </summary>
     Public Function RegValExists(ByVal Loc As String, ByVal Val As String) As Boolean
         On Error Resume Next
-        Dim Hkey As String() = Registry.CurrentUser.OpenSubKey(Loc).GetValueNames()
-        For Each value In Hkey
+        Dim ValueNames As String() = Registry.CurrentUser.OpenSubKey(Loc).GetValueNames()
+        For Each value In ValueNames
             If value = Val Then
                 If Registry.CurrentUser.OpenSubKey(Loc).GetValue(Val, Nothing) = Nothing Then
                     RegValExists = False

@@ -88,8 +88,8 @@ Partial Public Class MilestoneArchiver
                                     ' next due stamp becomes tomorrow at 08:30.
                                     Dim AddSetPeriod As String = Registry.GetValue(RegSTR & "\" & SlotToLoad, "7", "12:00")
                                     AddSetPeriod &= ":00"
-                                    Dim tempadditive As Date = DateTime.Parse(AddSetPeriod).AddDays(1)
-                                    Registry.SetValue(RegSTR & "\" & SlotToLoad, "7.5", tempadditive)
+                                    Dim NextDue As Date = DateTime.Parse(AddSetPeriod).AddDays(1)
+                                    Registry.SetValue(RegSTR & "\" & SlotToLoad, "7.5", NextDue)
                                 Else
                                     Continue For
                                 End If
@@ -107,8 +107,8 @@ Partial Public Class MilestoneArchiver
                                                 ' and the next due time is set 7 days later.
                                                 AddSetPeriod = AddSetPeriod.Remove(0, 4)
                                                 AddSetPeriod &= ":00"
-                                                Dim tempadditive As Date = DateTime.Parse(AddSetPeriod).AddDays(7)
-                                                Registry.SetValue(RegSTR & "\" & SlotToLoad, "7.5", tempadditive)
+                                                Dim NextDue As Date = DateTime.Parse(AddSetPeriod).AddDays(7)
+                                                Registry.SetValue(RegSTR & "\" & SlotToLoad, "7.5", NextDue)
                                             Else
                                                 Continue For
                                             End If
@@ -180,7 +180,7 @@ Partial Public Class MilestoneArchiver
     Public Sub Create_Archive(ByVal Slot As String)
         Control.CheckForIllegalCrossThreadCalls = False
         Dim tempLoadArray(10) As String
-        Dim temp0 As String = Nothing
+        Dim SequenceNo As String = Nothing
         Dim SaveLoc As String
         tempLoadProject_Reg(Slot, tempLoadArray)
         ' An empty source path skips the whole block and falls through to the failure handling at
@@ -212,10 +212,10 @@ FallbackSC:
                     GoTo FallbackSC
                 End If
             End If
-            temp0 = GetSequenceNo(Slot, SaveLoc, tempLoadArray(0))
+            SequenceNo = GetSequenceNo(Slot, SaveLoc, tempLoadArray(0))
             ' The archive base path is destination\Name-N, for example D:\Backups\Report-3. Each
             ' format adds its own extension below.
-            SaveLoc &= "\" & tempLoadArray(0) & "-" & temp0
+            SaveLoc &= "\" & tempLoadArray(0) & "-" & SequenceNo
             Select Case tempLoadArray(5).ToLower
                 Case "none"
                     Select Case tempLoadArray(1).ToLower
@@ -312,15 +312,15 @@ ZipArchive:
             ' The thread name selects which coordinating thread (SLC, IND or ALL) is resumed if it
             ' is suspended waiting for this archive.
             Select Case Threading.Thread.CurrentThread.Name
-                Case "_happy"
+                Case "SLC"
                     If SLC_Thread.ThreadState = Threading.ThreadState.Suspended Then
                         SLC_Thread.Resume()
                     End If
-                Case "_--"
+                Case "IND"
                     If IND_Thread.ThreadState = Threading.ThreadState.Suspended Then
                         IND_Thread.Resume()
                     End If
-                Case "_+"
+                Case "ALL"
                     If ALL_Thread.ThreadState = Threading.ThreadState.Suspended Then
                         ALL_Thread.Resume()
                     End If
@@ -333,7 +333,7 @@ All_Thread_Aborted:
         ' thread is resumed. The balloon uses the slot's name when it was loaded, otherwise the
         ' slot key.
         Select Case Threading.Thread.CurrentThread.Name
-            Case "_happy"
+            Case "SLC"
                 OnTray(Sub() MA_NotificationIcon.Icon = My.Resources.busyIco_failed)
                 If tempLoadArray(0) <> Nothing Then
                     OnTray(Sub() MA_NotificationIcon.ShowBalloonTip(5000, "", tempLoadArray(0) & " - Archive Failed", ToolTipIcon.None))
@@ -346,7 +346,7 @@ All_Thread_Aborted:
                 If SLC_Thread.ThreadState = Threading.ThreadState.Suspended Then
                     SLC_Thread.Resume()
                 End If
-            Case "_--"
+            Case "IND"
                 OnTray(Sub() MA_NotificationIcon.Icon = My.Resources.busyIco_failed)
                 If tempLoadArray(0) <> Nothing Then
                     OnTray(Sub() MA_NotificationIcon.ShowBalloonTip(5000, "", tempLoadArray(0) & " - Archive Failed", ToolTipIcon.None))
@@ -359,7 +359,7 @@ All_Thread_Aborted:
                 If IND_Thread.ThreadState = Threading.ThreadState.Suspended Then
                     IND_Thread.Resume()
                 End If
-            Case "_+"
+            Case "ALL"
                 OnTray(Sub() MA_NotificationIcon.Icon = My.Resources.busyIco_failed)
                 If tempLoadArray(0) <> Nothing Then
                     OnTray(Sub() MA_NotificationIcon.ShowBalloonTip(5000, "", tempLoadArray(0) & " - Archive Failed", ToolTipIcon.None))
@@ -494,7 +494,7 @@ All_Thread_Aborted:
         Selector.Controls.AddRange(New Control() {Projects, Archive_BTN})
         Selector.AcceptButton = Archive_BTN
         If Selector.ShowDialog() = DialogResult.OK Then
-            ArchRemember_STR = String.Join(ChrCon, Projects.CheckedItems.Cast(Of String).Select(Function(Item) Item.Substring(0, 9)))
+            ArchRemember_STR = String.Join(SlotSeparator, Projects.CheckedItems.Cast(Of String).Select(Function(Item) Item.Substring(0, 9)))
             Registry.SetValue(ConfigSTR, "ArchRemember", ArchRemember_STR)
             SLC_ArchiveMI()
         End If
@@ -524,14 +524,14 @@ All_Thread_Aborted:
     End Sub
     Private Sub IND_Arch(ByVal Slot As Object)
         OnTray(Sub() MA_NotificationIcon.Icon = My.Resources.busyIco)
-        Archive_Slot(Slot, "_--")
+        Archive_Slot(Slot, "IND")
         OnTray(Sub() MA_NotificationIcon.Icon = My.Resources.Ebony_Ivory)
     End Sub
     Private Sub ALL_Arch()
         OnTray(Sub() MA_NotificationIcon.Icon = My.Resources.busyIco)
         For i As Integer = 1 To 15
             Dim Slot As String = "Slot : " & Format(i, "00")
-            If Registry.GetValue(RegSTR & Slot, "", Nothing) = "[Occupied]" Then Archive_Slot(Slot, "_+")
+            If Registry.GetValue(RegSTR & Slot, "", Nothing) = "[Occupied]" Then Archive_Slot(Slot, "ALL")
         Next
         OnTray(Sub() MA_NotificationIcon.Icon = My.Resources.Ebony_Ivory)
     End Sub
@@ -540,10 +540,10 @@ All_Thread_Aborted:
     ''' </summary>
     Private Sub SLC_Arch()
         ArchRemember_STR = Registry.GetValue(ConfigSTR, "ArchRemember", "")
-        SLC = ArchRemember_STR.Split(New String() {ChrCon}, StringSplitOptions.RemoveEmptyEntries)
+        SLC = ArchRemember_STR.Split(New String() {SlotSeparator}, StringSplitOptions.RemoveEmptyEntries)
         OnTray(Sub() MA_NotificationIcon.Icon = My.Resources.busyIco)
         For Each Slot As String In SLC
-            Archive_Slot(Slot, "_happy")
+            Archive_Slot(Slot, "SLC")
         Next
         OnTray(Sub() MA_NotificationIcon.Icon = My.Resources.Ebony_Ivory)
         If CBool(Registry.GetValue(ConfigSTR, "SLC_Shutdown", 0)) Then Process.Start("shutdown", "-s -t 00")

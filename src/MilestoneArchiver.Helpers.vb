@@ -98,7 +98,7 @@ LeftClick:
     ''' tried. Slot 3 is tried only when a name is passed, using the field with that name appended.
     ''' Errors are skipped line by line, so a failed read leaves its slot as it was.
     ''' </summary>
-    Private Sub GetLNKs(Optional ByVal ApplicationNaem As String = Nothing)
+    Private Sub GetLNKs(Optional ByVal ApplicationName As String = Nothing)
         On Error Resume Next
         If Not FileIO.FileSystem.FileExists(CoreSTR & "\Cypher.dll") Then Exit Sub
         Dim asmInstance As Assembly = Assembly.LoadFrom(CoreSTR & "\Cypher.dll")
@@ -106,7 +106,7 @@ LeftClick:
         WebLNK(0) = aType.InvokeMember("PelronorBTN_OffLNK", BindingFlags.GetField, Type.DefaultBinder, "", New Object(-1) {})
         WebLNK(1) = aType.InvokeMember("PelronorBTN_FacLNK", BindingFlags.GetField, Type.DefaultBinder, "", New Object(-1) {})
         WebLNK(2) = aType.InvokeMember("PelronorBTN_TwiLNK", BindingFlags.GetField, Type.DefaultBinder, "", New Object(-1) {})
-        If Not ApplicationNaem Is Nothing Then WebLNK(3) = aType.InvokeMember("PelronorBTN_OffLNK_" & ApplicationNaem, BindingFlags.GetField, Type.DefaultBinder, "", New Object(-1) {})
+        If Not ApplicationName Is Nothing Then WebLNK(3) = aType.InvokeMember("PelronorBTN_OffLNK_" & ApplicationName, BindingFlags.GetField, Type.DefaultBinder, "", New Object(-1) {})
     End Sub
 
     ''' <summary>

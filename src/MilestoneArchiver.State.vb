@@ -112,7 +112,7 @@ Partial Public Class MilestoneArchiver
     ''' <summary>
     ''' SLC(-1) is an empty array with Length 0, not Nothing.
     ''' </summary>
-    Protected Friend SLC(-1), ArchFMT, ChrCon As String
+    Protected Friend SLC(-1), ArchFMT, SlotSeparator As String
 #End Region
 
     Protected Friend CurrentStage_Clr As Color = Color.Gold
@@ -198,7 +198,7 @@ Partial Public Class MilestoneArchiver
         If ShowUS Then Call Visibility()
 
         ZipExt(0) = ".bz2" : ZipExt(1) = ".zip" : ZipExt(2) = ".gz" : ZipExt(3) = ".7z"
-        ChrCon = ";"
+        SlotSeparator = ";"
     End Sub
 
     Protected Friend Sub MA_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
@@ -213,10 +213,10 @@ Partial Public Class MilestoneArchiver
 
         Dim i As Integer
         Dim Target As String
-        Dim Me_Slot As Integer = 1
+        Dim SlotNumber As Integer = 1
         ' Slot keys are zero-padded: "Slot : 01" through "Slot : 09", then "Slot : 10". The loop
         ' runs i = 0 to 8, so it visits slots 1 to 9.
-        Target = "Slot : 0" & CStr(Me_Slot)
+        Target = "Slot : 0" & CStr(SlotNumber)
 
         For i = 0 To 8
             ' The key's default value "[Occupied]" marks a used slot, and value "6" holds its
@@ -229,8 +229,8 @@ Partial Public Class MilestoneArchiver
                 End If
             End If
 
-            Me_Slot += 1
-            If Me_Slot <= 9 Then Target = "Slot : 0" & CStr(Me_Slot) Else Target = "Slot : " & CStr(Me_Slot)
+            SlotNumber += 1
+            If SlotNumber <= 9 Then Target = "Slot : 0" & CStr(SlotNumber) Else Target = "Slot : " & CStr(SlotNumber)
         Next
 
         ' Saved as a DWord so LoadRegKey can read it back through CBool.

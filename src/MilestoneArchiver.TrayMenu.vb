@@ -423,41 +423,41 @@ EH2:
 
         With Me.MA_ContextMenu
             Try
-                Dim iter As Integer = 1
-                Dim slot2 As String = "Slot : 0" & iter
+                Dim SlotNumber As Integer = 1
+                Dim SlotKey As String = "Slot : 0" & SlotNumber
                 ' Builds the 15 slot items "Slot : 01" to "Slot : 15". The submenu must be empty
                 ' on entry, as the popup handler leaves it, because the loop stops only when the
                 ' count is exactly 15.
                 While .MenuItems("Item_Archive").MenuItems.Count <> 15
                     ' Value 1 under a slot key holds its display name. A slot with no name is
                     ' listed under its slot label and disabled.
-                    If Registry.GetValue((RegSTR & slot2),
+                    If Registry.GetValue((RegSTR & SlotKey),
                                          1,
                                          Nothing) = Nothing Then
-                        .MenuItems("Item_Archive").MenuItems.Add(slot2)
+                        .MenuItems("Item_Archive").MenuItems.Add(SlotKey)
                         .MenuItems("Item_Archive").MenuItems(.MenuItems("Item_Archive").MenuItems.Count - 1).Enabled = False
                     Else
-                        .MenuItems("Item_Archive").MenuItems.Add(Registry.GetValue((RegSTR & slot2),
+                        .MenuItems("Item_Archive").MenuItems.Add(Registry.GetValue((RegSTR & SlotKey),
                                                                                    1,
-                                                                                   slot2))
+                                                                                   SlotKey))
                     End If
                     With Me.MA_ContextMenu.MenuItems("Item_Archive").MenuItems(.MenuItems("Item_Archive").MenuItems.Count - 1)
                         ' The item Name is unpadded ("Slot_3"), while Tag keeps the padded
                         ' registry subkey suffix ("Slot : 03").
-                        .Name = "Slot_" & iter
-                        .Tag = slot2
+                        .Name = "Slot_" & SlotNumber
+                        .Tag = SlotKey
                         AddHandler Me.MA_ContextMenu.MenuItems("Item_Archive").MenuItems(.Name).Click, AddressOf Individual_Archive
                     End With
-                    iter = (iter + 1)
+                    SlotNumber = (SlotNumber + 1)
                     ' Below 10 the number is zero-padded so the subkey names match, for example
                     ' "Slot : 09" and then "Slot : 10".
-                    If iter < 10 Then
-                        slot2 = "Slot : 0" & iter
+                    If SlotNumber < 10 Then
+                        SlotKey = "Slot : 0" & SlotNumber
                     Else
-                        slot2 = "Slot : " & iter
+                        SlotKey = "Slot : " & SlotNumber
                     End If
                 End While
-            Catch ex3 As Exception
+            Catch ex As Exception
                 MsgBox(ErrorToString)
             End Try
         End With

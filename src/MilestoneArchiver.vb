@@ -187,11 +187,11 @@ Partial Public Class MilestoneArchiver
 #End Region
 
     ''' <summary>
-    ''' Any error jumps to L0, which shows it and leaves, so later steps, including the navigation
-    ''' reset and the fade, do not run.
+    ''' Any error jumps to ErrorHandler, which shows it and leaves, so later steps, including the
+    ''' navigation reset and the fade, do not run.
     ''' </summary>
     Private Sub Load_Global()
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         LoadRegKey()
         ' When the panel is hidden, this only enables and shows it. The strip is built only on a
         ' call where the panel is already visible.
@@ -221,7 +221,7 @@ Partial Public Class MilestoneArchiver
                 .Visible = False
                 .Refresh()
                 ' NavBTN must derive from Control. Otherwise TryCast gives Nothing, AddHandler
-                ' fails, and the method ends at L0.
+                ' fails, and the method ends at ErrorHandler.
                 AddHandler TryCast(Nav_Left, Control).MouseClick, AddressOf Nav_MouseClick
                 AddHandler TryCast(Nav_Left, Control).MouseHover, AddressOf FadeStart
                 AddHandler TryCast(Nav_Left, Control).MouseLeave, AddressOf FadeStart_Hide
@@ -328,7 +328,7 @@ Partial Public Class MilestoneArchiver
         Nav_Next = Stage1_LB
         FadeStart(New Object, New EventArgs)
         Exit Sub
-L0:
+ErrorHandler:
         MsgBox(ErrorToString)
     End Sub
 

@@ -34,14 +34,14 @@ Namespace My
                         ' Strips the six-character "/indc_" prefix, so "/indc_Alpha" gives
                         ' "alpha", matched case-insensitively against each slot's value "1".
                         Dim Title As String = cmds(i).ToLower.Remove(0, 6)
-                        For i_0 As Integer = 1 To 15
+                        For SlotNumber As Integer = 1 To 15
                             Dim slotcheck As String = "Slot : "
                             ' Slot names are zero-padded to two digits: 7 becomes "Slot : 07", 12
                             ' stays "Slot : 12".
-                            If i_0 < 10 Then
-                                slotcheck = slotcheck & "0" & i_0
+                            If SlotNumber < 10 Then
+                                slotcheck = slotcheck & "0" & SlotNumber
                             Else
-                                slotcheck = slotcheck & i_0
+                                slotcheck = slotcheck & SlotNumber
                             End If
                             If MA.RegKeyExists(My.Forms.MilestoneArchiver.CurrentUSR, slotcheck) = True Then '= If SLOT:
                                 If MA.RegValExists(My.Forms.MilestoneArchiver.CurrentUSR & slotcheck, 1) = True Then '== IF TITLE VAL Exist
