@@ -138,11 +138,10 @@ Partial Public Class MilestoneArchiver
                                         Continue For
                                     Else
                                         If DateTime.Now.Day = ArchiveString.Substring(0, 2) Then
-                                            Dim tempDateTime As Date = DateTime.Now
                                             ' The date is built from this year and month plus the
                                             ' stored day and time. On the 5th at 09:30 or later,
                                             ' "05 09:30" is due and the flag is set to "1".
-                                            If DateTime.Compare(tempDateTime, DateTime.Parse(DateTime.Now.Year & "-" & DateTime.Now.Month & "-" & ArchiveString.Substring(0, 2) & " " & ArchiveString.Substring(3, 5))) >= 0 Then
+                                            If DateTime.Compare(DateTime.Now, DateTime.Parse(DateTime.Now.Year & "-" & DateTime.Now.Month & "-" & ArchiveString.Substring(0, 2) & " " & ArchiveString.Substring(3, 5))) >= 0 Then
                                                 Registry.SetValue(RegSTR & "\" & SlotToLoad, "7.5", "1", RegistryValueKind.String)
                                             Else
                                                 Continue For
@@ -271,7 +270,6 @@ ZipArchive:
                                     ArchEntry.Encryption = Ionic.Zip.EncryptionAlgorithm.WinZipAes256
                                     ArchEntry.Password = tempLoadArray(8)
                                 End If
-                                ArchEntry = Nothing
                             Next
                             .Comment = "Milestone Archive of '" & tempLoadArray(0) & "'."
                             ' Save first writes to the system temp folder.

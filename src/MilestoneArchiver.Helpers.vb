@@ -50,9 +50,7 @@ LeftClick:
     ''' </summary>
     Protected Friend Sub CCS()
         On Error Resume Next
-        ' Nothing is zero for an Integer, so the count starts at 0 and the later test means more
-        ' than zero.
-        Dim ErrorTotal As Integer = Nothing
+        Dim ErrorTotal As Integer = 0
         If Not FileIO.FileSystem.FileExists(CoreSTR & "\Launcher.exe") Then ErrorTotal += 1
         If Not FileIO.FileSystem.FileExists(CoreSTR & "\Cypher.dll") Then ErrorTotal += 1
         If Not FileIO.FileSystem.FileExists(CoreSTR & "\7zW.dll") Then ErrorTotal += 1
@@ -60,7 +58,7 @@ LeftClick:
         ' FontSTR is joined with no separator here, so it must already end with a backslash.
         ' CoreSTR is given one above.
         If Not FileIO.FileSystem.FileExists(FontSTR & "eurosti.ttf") Then ErrorTotal += 1
-        If ErrorTotal > Nothing Then End
+        If ErrorTotal > 0 Then End
     End Sub
     Private FontMemory As New List(Of IntPtr)
     ''' <summary>
@@ -103,10 +101,10 @@ LeftClick:
         If Not FileIO.FileSystem.FileExists(CoreSTR & "\Cypher.dll") Then Exit Sub
         Dim asmInstance As Assembly = Assembly.LoadFrom(CoreSTR & "\Cypher.dll")
         Dim aType As Type = asmInstance.GetType("Cypher.Cypher")
-        WebLNK(0) = aType.InvokeMember("PelronorBTN_OffLNK", BindingFlags.GetField, Type.DefaultBinder, "", New Object(-1) {})
-        WebLNK(1) = aType.InvokeMember("PelronorBTN_FacLNK", BindingFlags.GetField, Type.DefaultBinder, "", New Object(-1) {})
-        WebLNK(2) = aType.InvokeMember("PelronorBTN_TwiLNK", BindingFlags.GetField, Type.DefaultBinder, "", New Object(-1) {})
-        If Not ApplicationName Is Nothing Then WebLNK(3) = aType.InvokeMember("PelronorBTN_OffLNK_" & ApplicationName, BindingFlags.GetField, Type.DefaultBinder, "", New Object(-1) {})
+        WebLNK(0) = aType.InvokeMember("PelronorBTN_OffLNK", BindingFlags.GetField, Type.DefaultBinder, "", New Object() {})
+        WebLNK(1) = aType.InvokeMember("PelronorBTN_FacLNK", BindingFlags.GetField, Type.DefaultBinder, "", New Object() {})
+        WebLNK(2) = aType.InvokeMember("PelronorBTN_TwiLNK", BindingFlags.GetField, Type.DefaultBinder, "", New Object() {})
+        If Not ApplicationName Is Nothing Then WebLNK(3) = aType.InvokeMember("PelronorBTN_OffLNK_" & ApplicationName, BindingFlags.GetField, Type.DefaultBinder, "", New Object() {})
     End Sub
 
     ''' <summary>
@@ -199,8 +197,7 @@ RECOVR:
             Using raw As IO.FileStream = IO.File.Create(destinationFile)
                 Using compressor As BZip2OutputStream = New BZip2OutputStream(raw)
                     Dim buffer As Byte() = New Byte(2048) {}
-                    Dim n As Integer = 0
-                    n = input.Read(buffer, 0, buffer.Length)
+                    Dim n As Integer = input.Read(buffer, 0, buffer.Length)
                     Do While (n > 0)
                         compressor.Write(buffer, 0, n)
                         n = input.Read(buffer, 0, buffer.Length)
@@ -221,8 +218,7 @@ RECOVR:
             Using decompressor As BZip2InputStream = New BZip2InputStream(raw)
                 Using output As IO.FileStream = IO.File.Create(destinationFile)
                     Dim buffer As Byte() = New Byte(2048) {}
-                    Dim n As Integer = 0
-                    n = decompressor.Read(buffer, 0, buffer.Length)
+                    Dim n As Integer = decompressor.Read(buffer, 0, buffer.Length)
                     Do While (n > 0)
                         output.Write(buffer, 0, n)
                         n = decompressor.Read(buffer, 0, buffer.Length)
@@ -241,9 +237,7 @@ RECOVR:
         On Error GoTo ErrMsg
         Dim asmInstance As Assembly = Assembly.LoadFrom(CoreSTR & "\Cypher.dll")
         Dim aType As Type = asmInstance.GetType("Cypher.Pelronor.Functions.Encryption")
-        Dim enc = aType.InvokeMember("AESEncrypt", Reflection.BindingFlags.InvokeMethod, Type.DefaultBinder, "", New Object() {PlainText, Password, Salt})
-
-        Return enc
+        Return aType.InvokeMember("AESEncrypt", Reflection.BindingFlags.InvokeMethod, Type.DefaultBinder, "", New Object() {PlainText, Password, Salt})
 ErrMsg:
     End Function
 
@@ -251,12 +245,7 @@ ErrMsg:
         On Error GoTo ErrMsg
         Dim asmInstance As Assembly = Assembly.LoadFrom(CoreSTR & "\Cypher.dll")
         Dim aType As Type = asmInstance.GetType("Cypher.Pelronor.Functions.Encryption")
-        ' This object is replaced by the call result. On error the function returns Nothing, not
-        ' this object.
-        Dim dec = New Object()
-        dec = aType.InvokeMember("AESDecrypt", Reflection.BindingFlags.InvokeMethod, Type.DefaultBinder, "", New Object() {PlainText, Password, Salt})
-
-        Return dec
+        Return aType.InvokeMember("AESDecrypt", Reflection.BindingFlags.InvokeMethod, Type.DefaultBinder, "", New Object() {PlainText, Password, Salt})
 ErrMsg:
     End Function
 

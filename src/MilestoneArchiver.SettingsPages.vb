@@ -167,7 +167,7 @@ Partial Public Class MilestoneArchiver
 
             With File_Dialog
                 If sender.Text = Nothing Then
-                    .InitialDirectory = CStr(0)
+                    .InitialDirectory = "0"
                 Else
                     .InitialDirectory = sender.text
                 End If

@@ -23,21 +23,21 @@ Partial Public Class MilestoneArchiver
             End If
             ' Text longer than 21 characters keeps the first 21 and gets "..." appended, giving at
             ' most 24.
-            If OrigDir.ToString.Length > 21 Then OrigDir = OrigDir.ToString.Remove(21) & "..."
+            If OrigDir.Length > 21 Then OrigDir = OrigDir.Remove(21) & "..."
         End If
         If Not IsNothing(ArchDir) Then
             If ArchDir.EndsWith("\") Then
             Else
                 ArchDir = ".." & ArchDir.Substring(ArchDir.LastIndexOfAny({"\"c, "/"c}))
             End If
-            If ArchDir.ToString.Length > 21 Then ArchDir = ArchDir.ToString.Remove(21) & "..."
+            If ArchDir.Length > 21 Then ArchDir = ArchDir.Remove(21) & "..."
         End If
         If Not IsNothing(SecArchDir) Then
             If SecArchDir.EndsWith("\") Then
             Else
                 SecArchDir = ".." & SecArchDir.Substring(SecArchDir.LastIndexOfAny({"\"c, "/"c}))
             End If
-            If SecArchDir.ToString.Length > 21 Then SecArchDir = SecArchDir.ToString.Remove(21) & "..."
+            If SecArchDir.Length > 21 Then SecArchDir = SecArchDir.Remove(21) & "..."
         End If
 
         With Select_SlotLB
@@ -159,8 +159,6 @@ Partial Public Class MilestoneArchiver
     End Sub
     Private Sub Extract(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         If e.Button = Windows.Forms.MouseButtons.Left Then
-            Dim original_directory As String = Registry.GetValue(RegSTR & CurrentSlot, 4, Nothing)
-            Dim archive_directory As String = Registry.GetValue(RegSTR & CurrentSlot, 11, Nothing)
             With ExtractItems
                 ' An empty list is handled like a right click and resets the panel.
                 If Not .Enabled And Not .Visible Then
@@ -185,14 +183,11 @@ Partial Public Class MilestoneArchiver
                         ExtractPATH.RootFolder = System.Environment.SpecialFolder.Desktop
                         With ExtractPATH
                             If .ShowDialog() = System.Windows.Forms.DialogResult.OK Then
-                                ' The index is passed as a string and converted back to an Integer
-                                ' inside GetFileLocation.
-                                Dim ArchiveLocation As String = GetFileLocation(CStr(ExtractItems.SelectedIndex))
-                                Dim SaveLocation As String = Nothing
+                                Dim ArchiveLocation As String = GetFileLocation(ExtractItems.SelectedIndex)
                                 ' Example: archive "D:\Arch\p1.bz2" and chosen folder "E:\Out"
                                 ' give "\p1.bz2", then "E:\Out\p1". Only the last extension is
                                 ' removed.
-                                SaveLocation = ArchiveLocation.Substring(ArchiveLocation.LastIndexOfAny({"\"c, "/"c}))
+                                Dim SaveLocation As String = ArchiveLocation.Substring(ArchiveLocation.LastIndexOfAny({"\"c, "/"c}))
                                 SaveLocation = .SelectedPath & (SaveLocation.Remove(SaveLocation.LastIndexOf(".")))
 
                                 ' Taken from the shown name and lowercased, e.g. "p1.tar.GZ" gives
@@ -247,8 +242,7 @@ ResetExtractPanel:
             ' Errors reading the archive, such as a missing or corrupt file, are shown in a
             ' message box.
             Using Archive As Zip.ZipFile = Zip.ZipFile.Read(File_Location)
-                Dim e As Zip.ZipEntry
-                For Each e In Archive
+                For Each e As Zip.ZipEntry In Archive
                     If e.UsesEncryption Then
                         Try
                             ' A non-empty password typed in the shown box overrides the stored
@@ -290,9 +284,8 @@ ResetExtractPanel:
         ArchiveInfo(ExtractItems_List(ExtractItems.SelectedIndex), True)
     End Sub
 
-    Private Function GetFileLocation(ByVal PartialSTR As String) As String
-        Dim FullSTR As String = ExtractItems_List(PartialSTR)
-        Return (FullSTR)
+    Private Function GetFileLocation(ByVal Index As Integer) As String
+        Return ExtractItems_List(Index)
     End Function
 
     Private Sub Update_ExtractItems(ByVal Slot As String, Optional ByVal Clear_First As Boolean = True)
@@ -390,8 +383,7 @@ Skip:
 
         If NFO.FullName.ToLower.EndsWith(".zip") Then
             Using MyZip As Zip.ZipFile = Zip.ZipFile.Read(NFO.FullName)
-                Dim e As Zip.ZipEntry
-                For Each e In MyZip
+                For Each e As Zip.ZipEntry In MyZip
                     ' The first encrypted entry shows the prompt label, and the box too when no
                     ' password is stored; leaving here skips the Stage1_EPanel(1) call that would
                     ' hide them.

@@ -192,7 +192,7 @@ Partial Public Class MilestoneArchiver
         ElseIf Registry.GetValue(RegSTR, "Minimize", 0) = 2 Then
             ' Mode 2 restores the last state: MinimizeVal 0 gives ShowUS True. A missing value
             ' defaults to True, which starts the window hidden.
-            ShowUS = CBool(Registry.GetValue(RegSTR, "MinimizeVal", True)) : If ShowUS Then ShowUS = False Else ShowUS = True
+            ShowUS = Not CBool(Registry.GetValue(RegSTR, "MinimizeVal", True))
         End If
 
         If ShowUS Then Call Visibility()
@@ -216,13 +216,13 @@ Partial Public Class MilestoneArchiver
         Dim SlotNumber As Integer = 1
         ' Slot keys are zero-padded: "Slot : 01" through "Slot : 09", then "Slot : 10". The loop
         ' runs i = 0 to 8, so it visits slots 1 to 9.
-        Target = "Slot : 0" & CStr(SlotNumber)
+        Target = "Slot : 0" & SlotNumber
 
         For i = 0 To 8
             ' The key's default value "[Occupied]" marks a used slot, and value "6" holds its
             ' interval type.
             If Registry.GetValue(RegSTR & Target, Nothing, Nothing) = "[Occupied]" Then
-                If Registry.GetValue(RegSTR & Target, CStr(6), Nothing) = "Minute" Or Registry.GetValue(RegSTR & Target, CStr(6), Nothing) = "Hour" Then
+                If Registry.GetValue(RegSTR & Target, "6", Nothing) = "Minute" Or Registry.GetValue(RegSTR & Target, "6", Nothing) = "Hour" Then
                     Try
                     Catch ex As Exception
                     End Try
@@ -230,7 +230,7 @@ Partial Public Class MilestoneArchiver
             End If
 
             SlotNumber += 1
-            If SlotNumber <= 9 Then Target = "Slot : 0" & CStr(SlotNumber) Else Target = "Slot : " & CStr(SlotNumber)
+            If SlotNumber <= 9 Then Target = "Slot : 0" & SlotNumber Else Target = "Slot : " & SlotNumber
         Next
 
         ' Saved as a DWord so LoadRegKey can read it back through CBool.
@@ -241,7 +241,7 @@ Partial Public Class MilestoneArchiver
         Registry.SetValue(RegSTR & "\Intuition", "Location_X", Me.Location.X, RegistryValueKind.DWord) : Registry.SetValue(RegSTR & "\Intuition", "Location_Y", Me.Location.Y, RegistryValueKind.DWord)
 
         ' Disposing the icon removes it from the notification area when the form closes.
-        DirectCast(MA_NotificationIcon, IDisposable).Dispose()
+        MA_NotificationIcon.Dispose()
     End Sub
 
 #Region "Paint Background"
@@ -275,9 +275,9 @@ Partial Public Class MilestoneArchiver
 #Region "Class"
     Protected Friend Function ProcessesRunning(ByVal Processname As String) As Boolean
         Try
-            ' GetUpperBound(0) + 1 is the array length. No match gives -1 + 1 = 0, so the result
-            ' is False. Any exception also reports False.
-            Return ((Process.GetProcessesByName(Processname).GetUpperBound(0) + 1) <> 0)
+            ' No match gives an empty array, so the result is False. Any exception also reports
+            ' False.
+            Return Process.GetProcessesByName(Processname).Length <> 0
         Catch ex As Exception
             Return False
         End Try
@@ -316,7 +316,7 @@ Partial Public Class MilestoneArchiver
             End If
 
             pen.Width = 1 : Canvas.DrawRectangle(pen, New Rectangle(Control_Sender.Location, Control_Sender.Size - New Size(2, 2)))
-            pen.Dispose() : Canvas.Dispose() : Control_Sender = Nothing
+            pen.Dispose() : Canvas.Dispose()
         End If
     End Sub
 #End Region
@@ -486,7 +486,7 @@ Partial Public Class MilestoneArchiver
 
                     ' Slot value "9" holds the encryption setting, and "none" disables the
                     ' password box. The tooltip names the action a click would take.
-                    ComEncrypt = Registry.GetValue(RegSTR & "\" & CurrentSlot, CStr(9), Nothing)
+                    ComEncrypt = Registry.GetValue(RegSTR & "\" & CurrentSlot, "9", Nothing)
                     If ComEncrypt.ToLower = "none" Then
                         EncrTXT.Enabled = False : MA_ToolTip.SetToolTip(EncSett, "Enable Encryption")
                     Else

@@ -30,7 +30,7 @@ Partial Public Class MilestoneArchiver
         On Error GoTo EH
         ' Reloads the profile fields first so the page shows the stored values, not stale ones.
         LoadProject_Reg(CurrentSlot, False)
-        Dim SlotPath As String = (RegSTR & CurrentSlot)
+        Dim SlotPath As String = RegSTR & CurrentSlot
         Dim ACType,
             SLC_Time As Object
         If sender Is Stage2_LB Then
@@ -243,8 +243,8 @@ EH:
             Me.Visible = False : With Me.CreateGraphics : .Clear(Color.DimGray) : .Dispose() : End With
             For Each item As Object In MyBase.Controls
                 If TypeOf item Is Panel Then
-                    DirectCast(item, Object).Enabled = False
-                    DirectCast(item, Object).Visible = False
+                    item.Enabled = False
+                    item.Visible = False
                 End If
             Next
             ' Returns the window to the first stage while hidden, so it reopens there.
@@ -431,13 +431,13 @@ EH2:
                 While .MenuItems("Item_Archive").MenuItems.Count <> 15
                     ' Value 1 under a slot key holds its display name. A slot with no name is
                     ' listed under its slot label and disabled.
-                    If Registry.GetValue((RegSTR & SlotKey),
+                    If Registry.GetValue(RegSTR & SlotKey,
                                          1,
                                          Nothing) = Nothing Then
                         .MenuItems("Item_Archive").MenuItems.Add(SlotKey)
                         .MenuItems("Item_Archive").MenuItems(.MenuItems("Item_Archive").MenuItems.Count - 1).Enabled = False
                     Else
-                        .MenuItems("Item_Archive").MenuItems.Add(Registry.GetValue((RegSTR & SlotKey),
+                        .MenuItems("Item_Archive").MenuItems.Add(Registry.GetValue(RegSTR & SlotKey,
                                                                                    1,
                                                                                    SlotKey))
                     End If
@@ -448,7 +448,7 @@ EH2:
                         .Tag = SlotKey
                         AddHandler Me.MA_ContextMenu.MenuItems("Item_Archive").MenuItems(.Name).Click, AddressOf Individual_Archive
                     End With
-                    SlotNumber = (SlotNumber + 1)
+                    SlotNumber += 1
                     ' Below 10 the number is zero-padded so the subkey names match, for example
                     ' "Slot : 09" and then "Slot : 10".
                     If SlotNumber < 10 Then

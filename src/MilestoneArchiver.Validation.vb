@@ -247,7 +247,7 @@ Partial Public Class MilestoneArchiver
                         Else
                             ' This drops the characters at positions 2 and 3, so "ab--cd" becomes
                             ' "abcd". Remove throws if the text is shorter than four characters.
-                            SetValue(RegKeyTmp, 7, .Text.ToString.Remove(2, 2), RegistryValueKind.String)
+                            SetValue(RegKeyTmp, 7, .Text.Remove(2, 2), RegistryValueKind.String)
                             If RegValExists(CurrentUSR & CurrentSlot, "7.5") Then Registry.CurrentUser.OpenSubKey(CurrentUSR & CurrentSlot, True).DeleteValue("7.5")
 
                         End If
@@ -278,7 +278,7 @@ FurtherNavigation:
 
                 ' CreateGraphics draws outside the Paint cycle, so any repaint of the panel erases
                 ' the frame.
-                Dim Canvas As Graphics = TryCast(Controls(Nav_Current), Panel).CreateGraphics
+                Dim Canvas As Graphics = Controls(Nav_Current).CreateGraphics
                 Canvas.DrawRectangle(myPen, New Rectangle(.Location + New Size(1, 1), .Size - New Size(2, 2)))
                 If sender IsNot ExtractItems Then
                     myPen.Color = Color.Goldenrod
@@ -325,7 +325,7 @@ RaiseError:
             With CType(sender, Control)
                 .Region = New Region(New Rectangle(2, 2, .Width - 4, .Height - 4))
                 Dim myPen As Pen = New Pen(Color.DarkRed, 2)
-                Dim Canvas As Graphics = TryCast(Controls(Nav_Current), Panel).CreateGraphics
+                Dim Canvas As Graphics = Controls(Nav_Current).CreateGraphics
                 Canvas.DrawRectangle(myPen, New Rectangle(.Location + New Size(1, 1), .Size - New Size(2, 2)))
                 myPen.Color = Color.Firebrick
                 myPen.Width = 1
@@ -496,7 +496,7 @@ Finish:
             With CType(sender, Control)
                 .Region = New Region(New Rectangle(2, 2, .Width - 4, .Height - 4))
                 Dim myPen = New Pen(Color.DarkRed, 2)
-                Dim Canvas As Graphics = CType(Controls(Nav_Current), Panel).CreateGraphics
+                Dim Canvas As Graphics = Controls(Nav_Current).CreateGraphics
                 Canvas.DrawRectangle(myPen, New Rectangle(.Location + New Size(1, 1), .Size - New Size(2, 2)))
                 myPen.Color = Color.Firebrick
                 myPen.Width = 1

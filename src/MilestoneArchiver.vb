@@ -6,7 +6,7 @@ Imports MA
 Partial Public Class MilestoneArchiver
     Inherits System.Windows.Forms.Form
     ' Hides the caret
-    Private Declare Function HideCaret Lib "user32.dll" (ByVal hWnd As Boolean) As Boolean
+    Private Declare Function HideCaret Lib "user32.dll" (ByVal hWnd As IntPtr) As Boolean
 
 #Region "Global Declarations"
     ''' <summary>
