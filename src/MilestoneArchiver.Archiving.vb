@@ -284,19 +284,17 @@ ZipArchive:
                         Dim GZip_CompressLevel As Ionic.Zlib.CompressionLevel
                         Select Case tempLoadArray(6).ToLower
                             Case "very low"
-                                ' The levels are assigned as plain numbers converted to the
-                                ' Ionic.Zlib enum.
-                                GZip_CompressLevel = 1
+                                GZip_CompressLevel = CompressionLevel.BestSpeed
                             Case "low"
-                                GZip_CompressLevel = 3
+                                GZip_CompressLevel = Ionic.Zlib.CompressionLevel.Level3
                             Case "medium"
-                                GZip_CompressLevel = 5
+                                GZip_CompressLevel = Ionic.Zlib.CompressionLevel.Level5
                             Case "high"
-                                GZip_CompressLevel = 7
+                                GZip_CompressLevel = Ionic.Zlib.CompressionLevel.Level7
                             Case "insane"
-                                GZip_CompressLevel = 9
+                                GZip_CompressLevel = Ionic.Zlib.CompressionLevel.BestCompression
                             Case Else
-                                GZip_CompressLevel = 5
+                                GZip_CompressLevel = Ionic.Zlib.CompressionLevel.Level5
                         End Select
                         GZip_CompressFile(tempLoadArray(2), SaveLoc & FileIO.FileSystem.GetFileInfo(tempLoadArray(2)).Extension & ".gz", GZip_CompressLevel)
                     End If

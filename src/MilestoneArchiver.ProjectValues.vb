@@ -164,7 +164,7 @@ Partial Public Class MilestoneArchiver
         ComPassword = Nothing
         AutArch = Nothing
         AutArchInt = Nothing
-        If RegKeyExists("Software\Pelronor\Milestone Archiver\", CurrentSlot) = True Then
+        If RegKeyExists(CurrentUSR, CurrentSlot) = True Then
             ProName = Registry.GetValue(RegValue, 1, Nothing)
             ProType = Registry.GetValue(RegValue, 2, Nothing)
             OrigDir = Registry.GetValue(RegValue, 3, Nothing)
@@ -242,7 +242,7 @@ Partial Public Class MilestoneArchiver
         tComPassword = Nothing
         tAutArch = Nothing
         tAutArchInt = Nothing
-        If RegKeyExists("Software\Pelronor\Milestone Archiver\", CurrentSlot) = True Then
+        If RegKeyExists(CurrentUSR, CurrentSlot) = True Then
             tempValues(0) = Registry.GetValue(RegValue, 1, Nothing)
             tempValues(1) = Registry.GetValue(RegValue, 2, Nothing)
             tempValues(2) = Registry.GetValue(RegValue, 3, Nothing)

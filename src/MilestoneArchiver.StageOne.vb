@@ -55,7 +55,7 @@ Partial Public Class MilestoneArchiver
         Clear_ExtractItems()
         ' AndAlso keeps OpenSubKey from running when the key is missing, where it would return
         ' Nothing.
-        If RegKeyExists("Software\Pelronor\Milestone Archiver", sender.Text) AndAlso Registry.CurrentUser.OpenSubKey("Software\Pelronor\Milestone Archiver\" & sender.Text).ValueCount > 0 Then
+        If RegKeyExists(CurrentUSR, sender.Text) AndAlso Registry.CurrentUser.OpenSubKey(CurrentUSR & sender.Text).ValueCount > 0 Then
             DeleteBTN.Enabled = True
             If ComType = "None" Then
                 With ExtractBTN

@@ -284,8 +284,8 @@ EH2:
 
     Protected Friend Sub Load_Notification()
         With Me.MA_ContextMenu
-            ' The order of these items sets their indices. Load_ContextMenu relies on Show / Hide
-            ' being at index 0 and uses index 1 for the Shutdown item.
+            ' The order of these items sets their indices. Load_ContextMenu uses index 1 for the
+            ' Shutdown item.
             .MenuItems.Add("Show / Hide").Name = "Item_Visibility"
             .MenuItems.Add("-").Name = "Item_Sep1"
             .MenuItems.Add("Suspend Auto-Archive").Name = "Item_SusArchive"
@@ -295,9 +295,9 @@ EH2:
             .MenuItems.Add("Visit Pelronor Online").Name = "Item_VisitPelronor"
             ' The tab character indents the three link items under the disabled heading above
             ' them.
-            .MenuItems.Add("" & Chr(9) & "Facebook").Name = "Item_Fb"
-            .MenuItems.Add("" & Chr(9) & "Twitter").Name = "Item_Tw"
-            .MenuItems.Add("" & Chr(9) & "The Evrnetwork").Name = "Item_Evrnetwork"
+            .MenuItems.Add(vbTab & "Facebook").Name = "Item_Fb"
+            .MenuItems.Add(vbTab & "Twitter").Name = "Item_Tw"
+            .MenuItems.Add(vbTab & "The Evrnetwork").Name = "Item_Evrnetwork"
             .MenuItems.Add("-").Name = "Item_Sep3"
             .MenuItems.Add("Help Centre").Name = "Item_HC"
             .MenuItems.Add("Configuration").Name = "Item_Config"
@@ -346,21 +346,21 @@ EH2:
             With .MenuItems("Item_Fb")
                 .Name = "Item_Fb"
                 .Tag = "Item_Fb"
-                .Text = "" & Chr(9) & "Facebook"
+                .Text = vbTab & "Facebook"
                 .Visible = True
                 AddHandler .Click, AddressOf Pelronor_Online
             End With
             With .MenuItems("Item_Tw")
                 .Name = "Item_Tw"
                 .Tag = "Item_Tw"
-                .Text = "" & Chr(9) & "Twitter"
+                .Text = vbTab & "Twitter"
                 .Visible = True
                 AddHandler .Click, AddressOf Pelronor_Online
             End With
             With .MenuItems("Item_Evrnetwork")
                 .Name = "Item_Evrnetwork"
                 .Tag = "Item_Evrnetwork"
-                .Text = "" & Chr(9) & "The Evrnetwork"
+                .Text = vbTab & "The Evrnetwork"
                 .Visible = True
                 AddHandler .Click, AddressOf Pelronor_Online
             End With
@@ -410,9 +410,7 @@ EH2:
         If Me.Visible = True Then
             Me.MA_ContextMenu.MenuItems("Item_Visibility").Text = "Hide"
         Else
-            ' Index 0 is Item_Visibility because of the order in which Load_Notification adds the
-            ' items.
-            Me.MA_ContextMenu.MenuItems(0).Text = "Show"
+            Me.MA_ContextMenu.MenuItems("Item_Visibility").Text = "Show"
         End If
 
         ' The Shutdown item is inserted at index 1 on every popup. It is removed first so it never

@@ -74,7 +74,7 @@ Partial Public Class MilestoneArchiver
                         If .Text = Nothing Then
                             If GetValue(RegKeyTmp, 11, Nothing) <> Nothing Then
 
-                                Registry.CurrentUser.OpenSubKey("Software\Pelronor\Milestone Archiver\" & CurrentSlot, True).DeleteValue(11)
+                                Registry.CurrentUser.OpenSubKey(CurrentUSR & CurrentSlot, True).DeleteValue(11)
                             End If
                             GoTo RaiseError
                         Else
@@ -99,10 +99,10 @@ Partial Public Class MilestoneArchiver
                         Else
                             ' Value 5 is saved before the type check, so a rejected combination is
                             ' still stored.
-                            SetValue(RegSTR & CurrentSlot, 5, .Text)
+                            SetValue(RegKeyTmp, 5, .Text)
 
-                            ProType = GetValue(RegSTR & CurrentSlot, 2, Nothing)
-                            ComType = GetValue(RegSTR & CurrentSlot, 5, .Text)
+                            ProType = GetValue(RegKeyTmp, 2, Nothing)
+                            ComType = GetValue(RegKeyTmp, 5, .Text)
                             Select Case ComType.ToLower
                                 Case "none"
                                     Stage3EC_Panel(False, False)
@@ -145,9 +145,8 @@ Partial Public Class MilestoneArchiver
                             ' and values 9 and 10 are removed.
                             If .Text = Nothing Then
                                 Validate_Invalid(sender, e)
-                                Dim RegKey As String = "Software\Pelronor\Milestone Archiver\"
-                                If (GetValue(RegSTR & "\" & CurrentSlot, 9, Nothing) = Nothing) = False Then Registry.CurrentUser.OpenSubKey(RegKey & CurrentSlot, True).DeleteValue(9)
-                                If (GetValue(RegSTR & "\" & CurrentSlot, 10, Nothing) = Nothing) = False Then Registry.CurrentUser.OpenSubKey(RegKey & CurrentSlot, True).DeleteValue(10)
+                                If (GetValue(RegSTR & "\" & CurrentSlot, 9, Nothing) = Nothing) = False Then Registry.CurrentUser.OpenSubKey(CurrentUSR & CurrentSlot, True).DeleteValue(9)
+                                If (GetValue(RegSTR & "\" & CurrentSlot, 10, Nothing) = Nothing) = False Then Registry.CurrentUser.OpenSubKey(CurrentUSR & CurrentSlot, True).DeleteValue(10)
                                 Exit Sub
                             Else
                                 SetValue(RegKeyTmp, 9, "AES 256-bit", RegistryValueKind.String)
